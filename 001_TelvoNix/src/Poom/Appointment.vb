@@ -694,6 +694,12 @@ Partial Public NotInheritable Class Appointment
   End Sub
 
 
+  Public Function GetRecurrencePattern() As RecurrencePattern
+    Dim pIRecurrencePattern As IntPtr = IntPtr.Zero
+    CheckHResult(IAppointment_GetRecurrencePattern(ComPointer, pIRecurrencePattern))
+    Return New RecurrencePattern(Application, Me, pIRecurrencePattern)
+  End Function
+
   Public Sub ClearRecurrencePattern()
     CheckHResult(IAppointment_ClearRecurrencePattern(ComPointer))
   End Sub

@@ -294,6 +294,12 @@ Namespace Poom
             Core.CheckHResult(ICity_Delete(ComPointer))
         End Sub
 
+        Public Overrides Function Copy() As OutlookItem
+            Dim pICity As IntPtr = IntPtr.Zero
+            Core.CheckHResult(ICity_Copy(ComPointer, pICity))
+            Return New City(Application, pICity)
+        End Function
+
         Public Overrides Function ToString() As String
             ' This goes through the Name getter, so it makes a native call and can throw rather
             ' than return a cached string.

@@ -1461,6 +1461,12 @@ Namespace Poom
 			Core.CheckHResult(IContact_Delete(ComPointer))
 		End Sub
 		
+		Public Overrides Function Copy() As OutlookItem
+			Dim pIContact As IntPtr = IntPtr.Zero
+			Core.CheckHResult(IContact_Copy(ComPointer, pIContact))
+			Return New Contact(Application, pIContact)
+		End Function
+		
 		Public Overrides Function ToString() As String
 			' Each call reads FileAs from the native item. So ToString can throw whatever
 			' CheckHResult throws, and it returns whatever FileAs returns.

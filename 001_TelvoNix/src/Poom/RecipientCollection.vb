@@ -55,6 +55,15 @@ Namespace Poom
                 ByRef rpIRecipient As IntPtr _
             ) As Integer
 
+        Default Public ReadOnly Property Item(ByVal index As Integer) As Recipient
+            Get
+                If index < 0 OrElse index >= Count() Then Throw New ArgumentOutOfRangeException(GetExceptionString("Common_IndexOutOfBounds"))
+                Dim pIRecipient As IntPtr = IntPtr.Zero
+                CheckHResult(IRecipients_Item(ComPointer, index, pIRecipient))
+                Return New Recipient(pIRecipient)
+            End Get
+        End Property
+
 #End Region
 
 #Region "Remove"

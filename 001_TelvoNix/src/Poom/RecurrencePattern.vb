@@ -563,6 +563,15 @@ Namespace Poom
             ByVal pIException As IntPtr, ByVal iIndex As Integer, ByRef rpIException As IntPtr) As Integer
         End Function
 
+        Default Public ReadOnly Property Item(ByVal index As Integer) As RecurrenceException
+            Get
+                If index < 0 OrElse index >= Me.Count Then Throw New ArgumentOutOfRangeException(Core.GetExceptionString("Common_IndexOutOfBounds"))
+                Dim pIException As IntPtr = IntPtr.Zero
+                Core.CheckHResult(IExceptions_Item(Me.ComPointer, index, pIException))
+                Return New RecurrenceException(theApplication, myAppointmentItem, pIException)
+            End Get
+        End Property
+
         Private ReadOnly Property ComPointer() As System.IntPtr Implements IComWrapper.ComPointer
             Get
                 Return myIExceptions

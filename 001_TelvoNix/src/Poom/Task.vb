@@ -547,6 +547,21 @@ Namespace Poom
             End Try
         End Sub
 
+        ''' <summary>
+        ''' A task's pattern has no appointment, so its time properties are not supported.
+        ''' </summary>
+        Public Function GetRecurrencePattern() As RecurrencePattern
+            Dim pIRecurrencePattern As IntPtr = IntPtr.Zero
+            Core.CheckHResult(ITask_GetRecurrencePattern(ComPointer, pIRecurrencePattern))
+            Return New RecurrencePattern(Application, Nothing, pIRecurrencePattern)
+        End Function
+
+        Public Overrides Function Copy() As OutlookItem
+            Dim pITask As IntPtr = IntPtr.Zero
+            Core.CheckHResult(ITask_Copy(ComPointer, pITask))
+            Return New Task(Application, pITask)
+        End Function
+
         Public Sub ClearRecurrencePattern()
             Core.CheckHResult(ITask_ClearRecurrencePattern(ComPointer))
         End Sub

@@ -37,6 +37,14 @@ Namespace Poom
             End Get
         End Property
 
+        Public ReadOnly Property Items() As OutlookItemCollection
+            Get
+                Dim pItems As IntPtr = IntPtr.Zero
+                Core.CheckHResult(IFolder_get_Items(Me.ComPointer, pItems))
+                Return New OutlookItemCollection(Me, pItems)
+            End Get
+        End Property
+
         Friend ReadOnly Property ComPointer() As IntPtr Implements IComWrapper.ComPointer
             Get
                 Return myIFolder

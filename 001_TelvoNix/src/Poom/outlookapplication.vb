@@ -186,6 +186,12 @@ Namespace Poom
             End If
         End Function
 
+        Private Function GetDefaultFolderCore(ByVal folder As DefaultFolder) As Folder
+            Dim folderPtr As IntPtr = IntPtr.Zero
+            Core.CheckHResult(IPOutlookApp_GetDefaultFolder(Me.ComPointer, folder, folderPtr))
+            Return New Folder(Me, folderPtr)
+        End Function
+
         Public ReadOnly Property Calendar() As Folder    'property
             Get
                 If meIsDisposed Then Throw New ObjectDisposedException(Me.GetType.Name)

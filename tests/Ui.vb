@@ -1,0 +1,63 @@
+Imports System.Reflection
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Works the program's windows as a user would: each window it opens is handed to a handler, and
+''' each message box is closed with its text kept in Messages.
+''' </summary>
+Friend Module Ui
+
+    Public Messages As New List(Of String)
+
+    Private Const Hidden As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
+
+    ''' <summary>
+    ''' Runs action; while it runs, every new window goes to handler once and every message box is
+    ''' closed. Two timers, so boxes are closed while a handler waits on one.
+    ''' </summary>
+    Public Sub Run(ByVal action As Action, Optional ByVal handler As Action(Of Form) = Nothing)
+        Dim seen As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form))
+        Dim boxes As New Timer With {.Interval = 20}
+        Dim windows As New Timer With {.Interval = 20}
+        AddHandler boxes.Tick, Sub()
+                                   For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                       If f.Visible AndAlso f.GetType().Name = "MessageBoxForm" AndAlso seen.Add(f) Then
+                                           Messages.Add(CStr(f.GetType().GetField("msgbox_text", Hidden).GetValue(f)).Trim())
+                                           f.Close()
+                                       End If
+                                   Next
+                               End Sub
+        AddHandler windows.Tick, Sub()
+                                     For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                         If f.Visible AndAlso f.GetType().Name <> "MessageBoxForm" AndAlso seen.Add(f) Then handler(f)
+                                     Next
+                                 End Sub
+        boxes.Start()
+        windows.Start()
+        Try
+            action()
+        Finally
+            boxes.Stop()
+            windows.Stop()
+        End Try
+    End Sub
+
+    ''' <summary>A control of a form by its field name.</summary>
+    Public Function Ctl(Of T)(ByVal form As Form, ByVal name As String) As T
+        Return CType(form.GetType().GetProperty(name, Hidden).GetValue(form), T)
+    End Function
+
+    Public Sub Menu(ByVal form As Form, ByVal text As String)
+        form.Menu.MenuItems.Cast(Of MenuItem).First(Function(m) m.Text = text).PerformClick()
+    End Sub
+
+    ''' <summary>Starts the program's main window as its start does.</summary>
+    Public Function Start() As Form1
+        Messages.Clear()
+        Dim main As New Form1
+        main.Show()
+        Return main
+    End Function
+
+End Module
