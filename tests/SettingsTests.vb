@@ -1,24 +1,8 @@
-Imports Microsoft.Win32
-
 ''' <summary>
 ''' T2: Form2 as Form1's Settings menu opens it. Each test removes the settings key it writes.
 ''' </summary>
 Public Class SettingsTests
-    Implements IDisposable
-
-    Public Sub New()
-        Registry.LocalMachine.DeleteSubKeyTree(keyName, False)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Registry.LocalMachine.DeleteSubKeyTree(keyName, False)
-    End Sub
-
-    Private Shared Function Stored(ByVal name As String) As Object
-        Using key = Registry.LocalMachine.OpenSubKey(keyName)
-            Return key.GetValue(name)
-        End Using
-    End Function
+    Inherits CleanSettings
 
     ''' <summary>Opens Settings from the main window, fills the fields and presses Save.</summary>
     Private Shared Sub SaveSettings(ByVal main As Form, ByVal fields As Dictionary(Of String, String))
@@ -78,12 +62,7 @@ Public Class SettingsTests
 
     <Fact>
     Public Sub AfterTrialWrongCodeIsRefused()
-        Using key = Registry.LocalMachine.CreateSubKey(keyName)
-            key.SetValue("Timestamp", Date.Now.AddDays(-10).ToShortDateString())
-            For Each value In New Dictionary(Of String, String) From {{"Obs", "ZL3TST"}, {"Lat", "-43.5"}, {"Lon", "172.25"}, {"Hgt", "90"}, {"Reg", "1234"}, {"Sat", "AO-07"}, {"MinEl", "1"}, {"LclTime", "False"}}
-                key.SetValue(value.Key, value.Value)
-            Next
-        End Using
+        Store(Date.Now.AddDays(-10), "AO-07", "1234")
         Dim main = Ui.Start()
         Assert.False(Trial)
         SaveSettings(main, New Dictionary(Of String, String) From {{"HghtTxt", "200"}, {"RegNoTxt", "5678"}})

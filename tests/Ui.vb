@@ -30,7 +30,7 @@ Friend Module Ui
                                End Sub
         AddHandler windows.Tick, Sub()
                                      For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                         If f.Visible AndAlso f.GetType().Name <> "MessageBoxForm" AndAlso seen.Add(f) Then handler(f)
+                                         If f.Visible AndAlso f.GetType().Name <> "MessageBoxForm" AndAlso seen.Add(f) AndAlso handler IsNot Nothing Then handler(f)
                                      Next
                                  End Sub
         boxes.Start()
@@ -48,6 +48,11 @@ Friend Module Ui
         Return CType(form.GetType().GetProperty(name, Hidden).GetValue(form), T)
     End Function
 
+    ''' <summary>Clicks a control as the user does, so its Click handlers run.</summary>
+    Public Sub Click(ByVal control As Control)
+        GetType(Control).GetMethod("OnClick", Hidden).Invoke(control, {EventArgs.Empty})
+    End Sub
+
     Public Sub Menu(ByVal form As Form, ByVal text As String)
         form.Menu.MenuItems.Cast(Of MenuItem).First(Function(m) m.Text = text).PerformClick()
     End Sub
@@ -61,3 +66,34 @@ Friend Module Ui
     End Function
 
 End Module
+
+''' <summary>
+''' Tests that start the program: each begins and ends without the settings key.
+''' </summary>
+Public MustInherit Class CleanSettings
+    Implements IDisposable
+
+    Protected Sub New()
+        Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(keyName, False)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(keyName, False)
+    End Sub
+
+    ''' <summary>Stores settings as a run on the given day would have.</summary>
+    Protected Shared Sub Store(ByVal firstRun As Date, ByVal sat As String, ByVal code As String)
+        Using key = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(keyName)
+            key.SetValue("Timestamp", firstRun.ToShortDateString())
+            For Each value In New Dictionary(Of String, String) From {{"Obs", "ZL3TST"}, {"Lat", "-43.5"}, {"Lon", "172.25"}, {"Hgt", "90"}, {"Reg", code}, {"Sat", sat}, {"MinEl", "1"}, {"LclTime", "False"}}
+                key.SetValue(value.Key, value.Value)
+            Next
+        End Using
+    End Sub
+
+    Protected Shared Function Stored(ByVal name As String) As Object
+        Using key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(keyName)
+            Return key.GetValue(name)
+        End Using
+    End Function
+End Class

@@ -268,6 +268,68 @@ Module Module1
 
     End Sub
 
+    ''' <summary>
+    ''' Reads SatName's two-line element set from nasa.txt in the program's folder (PathName) and
+    ''' derives what the PROC routines read. A missing file or name is said in a message box, and
+    ''' then nothing is computed.
+    ''' </summary>
+    Public Function ReadElements() As Boolean
+
+        Dim FileName As String
+        Dim Lines() As String
+        Dim L1, L2 As String
+        Dim X As Integer
+        Dim YE, TEG As Single
+        Dim DayE As Double
+
+        FileName = System.IO.Path.Combine(PathName, "nasa.txt")
+        If Not System.IO.File.Exists(FileName) Then
+            MsgBox("Elements file " & FileName & " not found", , "Elements")
+            Return False
+        End If
+        Lines = System.IO.File.ReadAllLines(FileName)
+        X = 0
+        While X + 2 < Lines.Length AndAlso Trim(Lines(X)) <> SatName
+            X = X + 1
+        End While
+        If X + 2 >= Lines.Length Then
+            MsgBox(SatName & " is not in " & FileName, , "Elements")
+            Return False
+        End If
+        L1 = Lines(X + 1)
+        L2 = Lines(X + 2)
+
+        YE = Val(Mid(L1, 19, 2)) 'epoch year
+        If YE < 57 Then YE = YE + 2000 Else YE = YE + 1900
+        DayE = Val(Mid(L1, 21, 12)) 'epoch day of year
+        DE = FNday(YE, 1, 0) + Int(DayE)
+        TES = DayE - Int(DayE)
+        M2 = 2 * PI * Val(Mid(L1, 34, 10)) 'first derivative term
+        M3 = 2 * PI * Val(Mid(L1, 45, 1) & "0." & Mid(L1, 46, 5)) * 10 ^ Val(Mid(L1, 51, 2))
+        INCS = RAD(Val(Mid(L2, 9, 8)))
+        RAS = RAD(Val(Mid(L2, 18, 8)))
+        ECS = Val("0." & Mid(L2, 27, 7))
+        WPS = RAD(Val(Mid(L2, 35, 8)))
+        MAS = RAD(Val(Mid(L2, 44, 8)))
+        MMS = 2 * PI * Val(Mid(L2, 53, 11)) 'radians a day
+        RVS = Val(Mid(L2, 64, 5)) 'orbit number at epoch
+
+        EC2 = Sqrt(1 - ECS * ECS)
+        N0 = MMS / 86400 'radians a second
+        A0 = (GM / N0 / N0) ^ (1 / 3) 'semi-major axis
+        B0 = A0 * EC2
+        PC = 1.5 * J2 * (RE * A0 / B0 / B0) ^ 2 * MMS 'precession constant
+        QD = -PC * Cos(INCS) 'node precession
+        WD = PC * (5 * Cos(INCS) ^ 2 - 1) / 2 'perigee precession
+
+        TEG = DE - FNday(YG, 1, 0) + TES 'days since YG
+        GHAE = RAD(G0) + TEG * WE
+        MRSE = RAD(G0) + TEG * WW + PI
+        MASE = RAD(MAS0) + MASD * TEG
+        Return True
+
+    End Function
+
     Public Function GenerateRegCode(ByRef RegName As String) As String
 
         Dim X As Integer
