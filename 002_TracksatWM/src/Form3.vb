@@ -284,9 +284,9 @@ Public Class Form3
     Private Sub Add_Apntmnt(ByVal ADate As String, ByVal ATime As String, ByVal ADur As String, ByVal AEl As String)
         Dim OLdate, OLtime As Date
         Dim OLdur As TimeSpan
-        ' This parses the strings shown in the list back into values. TimeSpan.Parse reads "0:28"
-        ' as 28 minutes.
-        OLdate = FormatDateTime(ADate)
+        ' This parses the strings shown in the list back into values: the date's day and month,
+        ' without the bracketed weekday. TimeSpan.Parse reads "0:28" as 28 minutes.
+        OLdate = FormatDateTime(Mid(ADate, 1, 6))
         OLtime = FormatDateTime(ATime)
         OLdur = TimeSpan.Parse(ADur)
         Dim SpanTime As Double

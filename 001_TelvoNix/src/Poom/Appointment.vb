@@ -41,7 +41,7 @@ Partial Public NotInheritable Class Appointment
         ByRef ppwsz As IntPtr) As Integer
 
 
-  Private Declare Function IAppointment_put_Categories Lib "poomlib.dll" ( _
+  Private Declare Unicode Function IAppointment_put_Categories Lib "poomlib.dll" ( _
         ByVal self As IntPtr, _
         ByRef pwsz As String) As Integer
 
@@ -74,7 +74,7 @@ Partial Public NotInheritable Class Appointment
         ByRef pzLocation As IntPtr) As Integer
 
 
-  Private Declare Function IAppointment_put_Location Lib "poomlib.dll" ( _
+  Private Declare Unicode Function IAppointment_put_Location Lib "poomlib.dll" ( _
         ByVal self As IntPtr, _
         ByRef zLocation As String) As Integer
 
@@ -122,7 +122,7 @@ Partial Public NotInheritable Class Appointment
         ByRef pzFile As IntPtr) As Integer
 
 
-  Private Declare Function IAppointment_put_ReminderSoundFile Lib "poomlib.dll" ( _
+  Private Declare Unicode Function IAppointment_put_ReminderSoundFile Lib "poomlib.dll" ( _
         ByVal self As IntPtr, _
         ByRef zFile As String) As Integer
 
@@ -151,7 +151,7 @@ Partial Public NotInheritable Class Appointment
         ByRef rbzSubject As IntPtr) As Integer
 
 
-  Private Declare Function IAppointment_put_Subject Lib "poomlib.dll" ( _
+  Private Declare Unicode Function IAppointment_put_Subject Lib "poomlib.dll" ( _
         ByVal self As IntPtr, _
         ByRef zBody As String) As Integer
 
@@ -171,7 +171,7 @@ Partial Public NotInheritable Class Appointment
         ByRef rzBody As IntPtr) As Integer
 
 
-  Private Declare Function IAppointment_put_Body Lib "poomlib.dll" ( _
+  Private Declare Unicode Function IAppointment_put_Body Lib "poomlib.dll" ( _
         ByVal self As IntPtr, _
         ByRef zBody As String) As Integer
 
@@ -589,6 +589,14 @@ Partial Public NotInheritable Class Appointment
       CheckHResult(IAppointment_put_BodyInk(ComPointer, blockContainingInk.BaseAddress))
       blockContainingInk.Free()
     End Set
+  End Property
+
+  Public ReadOnly Property Recipients() As RecipientCollection
+    Get
+      Dim pRecipients As IntPtr = IntPtr.Zero
+      CheckHResult(IAppointment_get_Recipients(ComPointer, pRecipients))
+      Return New RecipientCollection(Application, pRecipients)
+    End Get
   End Property
 
   Public ReadOnly Property Oid() As Integer

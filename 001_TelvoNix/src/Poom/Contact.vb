@@ -28,101 +28,101 @@ Namespace Poom
 		''' marshaller to convert.
 		''' </summary>
 		Private Declare Function IContact_get_BusinessFaxNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_BusinessFaxNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zBusinessFaxNumber As String) As Integer
+		Private Declare Unicode Function IContact_put_BusinessFaxNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zBusinessFaxNumber As String) As Integer
 		Private Declare Function IContact_get_CompanyName Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_CompanyName Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zCompanyName As String) As Integer
+		Private Declare Unicode Function IContact_put_CompanyName Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zCompanyName As String) As Integer
 		Private Declare Function IContact_get_Department Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_Department Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zDepartment As String) As Integer
+		Private Declare Unicode Function IContact_put_Department Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zDepartment As String) As Integer
 		Private Declare Function IContact_get_Email1Address Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_Email1Address Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zEmail1Address As String) As Integer
+		Private Declare Unicode Function IContact_put_Email1Address Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zEmail1Address As String) As Integer
 		Private Declare Function IContact_get_MobileTelephoneNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_MobileTelephoneNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zMobileTelephoneNumber As String) As Integer
+		Private Declare Unicode Function IContact_put_MobileTelephoneNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zMobileTelephoneNumber As String) As Integer
 		Private Declare Function IContact_get_OfficeLocation Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_OfficeLocation Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zOfficeLocation As String) As Integer
+		Private Declare Unicode Function IContact_put_OfficeLocation Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zOfficeLocation As String) As Integer
 		Private Declare Function IContact_get_PagerNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_PagerNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zPagerNumber As String) As Integer
+		Private Declare Unicode Function IContact_put_PagerNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zPagerNumber As String) As Integer
 		Private Declare Function IContact_get_BusinessTelephoneNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_BusinessTelephoneNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zBusinessTelephoneNumber As String) As Integer
+		Private Declare Unicode Function IContact_put_BusinessTelephoneNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zBusinessTelephoneNumber As String) As Integer
 		Private Declare Function IContact_get_JobTitle Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_JobTitle Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zJobTitle As String) As Integer
+		Private Declare Unicode Function IContact_put_JobTitle Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zJobTitle As String) As Integer
 		Private Declare Function IContact_get_HomeTelephoneNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_HomeTelephoneNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zHomeTelephoneNumber As String) As Integer
+		Private Declare Unicode Function IContact_put_HomeTelephoneNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zHomeTelephoneNumber As String) As Integer
 		Private Declare Function IContact_get_Email2Address Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_Email2Address Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zEmail2Address As String) As Integer
+		Private Declare Unicode Function IContact_put_Email2Address Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zEmail2Address As String) As Integer
 		Private Declare Function IContact_get_Spouse Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_Spouse Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zSpouse As String) As Integer
+		Private Declare Unicode Function IContact_put_Spouse Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zSpouse As String) As Integer
 		Private Declare Function IContact_get_Email3Address Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_Email3Address Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zEmail3Address As String) As Integer
+		Private Declare Unicode Function IContact_put_Email3Address Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zEmail3Address As String) As Integer
 		Private Declare Function IContact_get_Home2TelephoneNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_Home2TelephoneNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zHome2TelephoneNumber As String) As Integer
+		Private Declare Unicode Function IContact_put_Home2TelephoneNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zHome2TelephoneNumber As String) As Integer
 		Private Declare Function IContact_get_HomeFaxNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_HomeFaxNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zHomeFaxNumber As String) As Integer
+		Private Declare Unicode Function IContact_put_HomeFaxNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zHomeFaxNumber As String) As Integer
 		Private Declare Function IContact_get_CarTelephoneNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_CarTelephoneNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zCarTelephoneNumber As String) As Integer
+		Private Declare Unicode Function IContact_put_CarTelephoneNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zCarTelephoneNumber As String) As Integer
 		Private Declare Function IContact_get_AssistantName Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_AssistantName Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zAssistantName As String) As Integer
+		Private Declare Unicode Function IContact_put_AssistantName Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zAssistantName As String) As Integer
 		Private Declare Function IContact_get_AssistantTelephoneNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_AssistantTelephoneNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zAssistantTelephoneNumber As String) As Integer
+		Private Declare Unicode Function IContact_put_AssistantTelephoneNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zAssistantTelephoneNumber As String) As Integer
 		Private Declare Function IContact_get_Children Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_Children Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zChildren As String) As Integer
+		Private Declare Unicode Function IContact_put_Children Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zChildren As String) As Integer
 		Private Declare Function IContact_get_Categories Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_Categories Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zCategories As String) As Integer
+		Private Declare Unicode Function IContact_put_Categories Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zCategories As String) As Integer
 		Private Declare Function IContact_get_WebPage Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_WebPage Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zWebPage As String) As Integer
+		Private Declare Unicode Function IContact_put_WebPage Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zWebPage As String) As Integer
 		Private Declare Function IContact_get_Business2TelephoneNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_Business2TelephoneNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zBusiness2TelephoneNumber As String) As Integer
+		Private Declare Unicode Function IContact_put_Business2TelephoneNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zBusiness2TelephoneNumber As String) As Integer
 		Private Declare Function IContact_get_Title Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_Title Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zTitle As String) As Integer
+		Private Declare Unicode Function IContact_put_Title Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zTitle As String) As Integer
 		Private Declare Function IContact_get_FirstName Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_FirstName Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zFirstName As String) As Integer
+		Private Declare Unicode Function IContact_put_FirstName Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zFirstName As String) As Integer
 		Private Declare Function IContact_get_MiddleName Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_MiddleName Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zMiddleName As String) As Integer
+		Private Declare Unicode Function IContact_put_MiddleName Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zMiddleName As String) As Integer
 		Private Declare Function IContact_get_LastName Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_LastName Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zLastName As String) As Integer
+		Private Declare Unicode Function IContact_put_LastName Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zLastName As String) As Integer
 		Private Declare Function IContact_get_Suffix Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_Suffix Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zSuffix As String) As Integer
+		Private Declare Unicode Function IContact_put_Suffix Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zSuffix As String) As Integer
 		Private Declare Function IContact_get_HomeAddressStreet Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_HomeAddressStreet Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zHomeAddressStreet As String) As Integer
+		Private Declare Unicode Function IContact_put_HomeAddressStreet Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zHomeAddressStreet As String) As Integer
 		Private Declare Function IContact_get_HomeAddressCity Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_HomeAddressCity Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zHomeAddressCity As String) As Integer
+		Private Declare Unicode Function IContact_put_HomeAddressCity Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zHomeAddressCity As String) As Integer
 		Private Declare Function IContact_get_HomeAddressState Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_HomeAddressState Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zHomeAddressState As String) As Integer
+		Private Declare Unicode Function IContact_put_HomeAddressState Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zHomeAddressState As String) As Integer
 		Private Declare Function IContact_get_HomeAddressPostalCode Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_HomeAddressPostalCode Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zHomeAddressPostalCode As String) As Integer
+		Private Declare Unicode Function IContact_put_HomeAddressPostalCode Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zHomeAddressPostalCode As String) As Integer
 		Private Declare Function IContact_get_HomeAddressCountry Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_HomeAddressCountry Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zHomeAddressCountry As String) As Integer
+		Private Declare Unicode Function IContact_put_HomeAddressCountry Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zHomeAddressCountry As String) As Integer
 		Private Declare Function IContact_get_OtherAddressStreet Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_OtherAddressStreet Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zOtherAddressStreet As String) As Integer
+		Private Declare Unicode Function IContact_put_OtherAddressStreet Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zOtherAddressStreet As String) As Integer
 		Private Declare Function IContact_get_OtherAddressCity Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_OtherAddressCity Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zOtherAddressCity As String) As Integer
+		Private Declare Unicode Function IContact_put_OtherAddressCity Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zOtherAddressCity As String) As Integer
 		Private Declare Function IContact_get_OtherAddressState Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_OtherAddressState Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zOtherAddressState As String) As Integer
+		Private Declare Unicode Function IContact_put_OtherAddressState Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zOtherAddressState As String) As Integer
 		Private Declare Function IContact_get_OtherAddressPostalCode Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_OtherAddressPostalCode Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zOtherAddressPostalCode As String) As Integer
+		Private Declare Unicode Function IContact_put_OtherAddressPostalCode Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zOtherAddressPostalCode As String) As Integer
 		Private Declare Function IContact_get_OtherAddressCountry Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_OtherAddressCountry Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zOtherAddressCountry As String) As Integer
+		Private Declare Unicode Function IContact_put_OtherAddressCountry Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zOtherAddressCountry As String) As Integer
 		Private Declare Function IContact_get_BusinessAddressStreet Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_BusinessAddressStreet Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zBusinessAddressStreet As String) As Integer
+		Private Declare Unicode Function IContact_put_BusinessAddressStreet Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zBusinessAddressStreet As String) As Integer
 		Private Declare Function IContact_get_BusinessAddressCity Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_BusinessAddressCity Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zBusinessAddressCity As String) As Integer
+		Private Declare Unicode Function IContact_put_BusinessAddressCity Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zBusinessAddressCity As String) As Integer
 		Private Declare Function IContact_get_BusinessAddressState Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_BusinessAddressState Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zBusinessAddressState As String) As Integer
+		Private Declare Unicode Function IContact_put_BusinessAddressState Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zBusinessAddressState As String) As Integer
 		Private Declare Function IContact_get_BusinessAddressPostalCode Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_BusinessAddressPostalCode Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zBusinessAddressPostalCode As String) As Integer
+		Private Declare Unicode Function IContact_put_BusinessAddressPostalCode Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zBusinessAddressPostalCode As String) As Integer
 		Private Declare Function IContact_get_BusinessAddressCountry Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_BusinessAddressCountry Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zBusinessAddressCountry As String) As Integer
+		Private Declare Unicode Function IContact_put_BusinessAddressCountry Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zBusinessAddressCountry As String) As Integer
 		Private Declare Function IContact_get_RadioTelephoneNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_RadioTelephoneNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zRadioTelephoneNumber As String) As Integer
+		Private Declare Unicode Function IContact_put_RadioTelephoneNumber Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zRadioTelephoneNumber As String) As Integer
 		Private Declare Function IContact_get_FileAs Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_FileAs Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zFileAs As String) As Integer
+		Private Declare Unicode Function IContact_put_FileAs Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zFileAs As String) As Integer
 		Private Declare Function IContact_get_Body Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_Body Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zBody As String) As Integer
+		Private Declare Unicode Function IContact_put_Body Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zBody As String) As Integer
 		Private Declare Function IContact_get_YomiCompanyName Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_YomiCompanyName Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zYomiCompanyName As String) As Integer
+		Private Declare Unicode Function IContact_put_YomiCompanyName Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zYomiCompanyName As String) As Integer
 		Private Declare Function IContact_get_YomiFirstName Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_YomiFirstName Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zYomiFirstName As String) As Integer
+		Private Declare Unicode Function IContact_put_YomiFirstName Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zYomiFirstName As String) As Integer
 		Private Declare Function IContact_get_YomiLastName Lib "poomlib.dll" (ByVal self As IntPtr, ByRef rbz As IntPtr) As Integer
-		Private Declare Function IContact_put_YomiLastName Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zYomiLastName As String) As Integer
+		Private Declare Unicode Function IContact_put_YomiLastName Lib "poomlib.dll" (ByVal self As IntPtr, ByRef zYomiLastName As String) As Integer
 		''' <summary>
 		''' Unlike the string pairs, the ink functions take the blob pointer by value. The caller
 		''' supplies the memory for the getter as well as the setter.

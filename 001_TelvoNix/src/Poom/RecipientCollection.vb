@@ -44,6 +44,11 @@ Namespace Poom
             ByRef rpIRecipient As IntPtr _
             ) As Integer
 
+        Public Function Add(ByVal name As String) As Recipient
+            Dim pIRecipient As IntPtr = IntPtr.Zero
+            CheckHResult(IRecipients_Add(ComPointer, name, pIRecipient))
+            Return New Recipient(pIRecipient)
+        End Function
 
 #End Region
 
