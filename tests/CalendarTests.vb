@@ -7,40 +7,34 @@ Public Class CalendarTests
 
     <Fact>
     Public Sub CheckedPassesBecomeAppointments()
-        Dim log = IO.Path.GetTempFileName()
-        Environment.SetEnvironmentVariable("DEVICE_STORE_LOG", log)
-        Try
-            Dim main = Ui.Start()
-            Dim rows As New List(Of String())
-            Ui.Run(Sub() Ui.Menu(main, "AOS"),
-                   Sub(f)
-                       Ui.Ctl(Of ComboBox)(f, "ComboBox1").SelectedIndex = 0
-                       For Each item In Ui.Ctl(Of ListView)(f, "LView1").Items.Cast(Of ListViewItem).Take(2)
-                           item.Checked = True
-                           rows.Add(item.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(s) s.Text).ToArray())
-                       Next
-                       Ui.Ctl(Of Button)(f, "Button2").PerformClick()
-                       f.Close()
-                       f.Dispose()
-                   End Sub)
-            main.Dispose()
-
-            Dim stored = IO.File.ReadAllLines(log).Select(Function(line) line.Split(ControlChars.Tab).Skip(1).ToDictionary(Function(p) p.Split("="c)(0), Function(p) p.Substring(p.IndexOf("="c) + 1))).ToList()
-            Assert.Equal(2, rows.Count)
-            Assert.Equal(2, stored.Count)
-            For n As Integer = 0 To 1
-                Dim row = rows(n)
-                ' The list shows UTC, so the calendar gets the time shifted by TimeOffset.
-                Dim start = Date.ParseExact(row(0).Substring(0, 6) & " " & Date.Today.Year & " " & row(1), "dd MMM yyyy HH:mm", Globalization.CultureInfo.InvariantCulture).AddHours(TimeOffset)
-                Assert.Equal("TrackSat/WM AOS: AO-07", stored(n)("Subject"))
-                Assert.Equal(start.ToString("yyyy-MM-dd HH:mm"), stored(n)("Start"))
-                Assert.Equal(CStr(TimeSpan.Parse(row(2)).TotalMinutes), stored(n)("Duration"))
-                Assert.Equal("AO-07 is due to make a pass with a maximum elevation of " & row(3) & " degrees", stored(n)("Body"))
-            Next
-        Finally
-            Environment.SetEnvironmentVariable("DEVICE_STORE_LOG", Nothing)
-            IO.File.Delete(log)
-        End Try
+        Dim rows As New List(Of String())
+        Dim stored = Ui.Saved(Sub()
+                                  Dim main = Ui.Start()
+                                  Ui.Run(Sub() Ui.Menu(main, "AOS"),
+                                         Sub(f)
+                                             Ui.Ctl(Of ComboBox)(f, "ComboBox1").SelectedIndex = 0
+                                             For Each item In Ui.Ctl(Of ListView)(f, "LView1").Items.Cast(Of ListViewItem).Take(2)
+                                                 item.Checked = True
+                                                 rows.Add(item.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(s) s.Text).ToArray())
+                                             Next
+                                             Ui.Ctl(Of Button)(f, "Button2").PerformClick()
+                                             f.Close()
+                                             f.Dispose()
+                                         End Sub)
+                                  main.Dispose()
+                              End Sub)
+        Assert.Equal(2, rows.Count)
+        Assert.Equal(2, stored.Count)
+        For n As Integer = 0 To 1
+            Dim row = rows(n)
+            ' The list shows UTC, so the calendar gets the time shifted by TimeOffset.
+            Dim start = Date.ParseExact(row(0).Substring(0, 6) & " " & Date.Today.Year & " " & row(1), "dd MMM yyyy HH:mm", Globalization.CultureInfo.InvariantCulture).AddHours(TimeOffset)
+            Assert.StartsWith("Appointment ", stored(n)("Kind"))
+            Assert.Equal("TrackSat/WM AOS: AO-07", stored(n)("Subject"))
+            Assert.Equal(start.ToString("yyyy-MM-dd HH:mm"), stored(n)("Start"))
+            Assert.Equal(CStr(TimeSpan.Parse(row(2)).TotalMinutes), stored(n)("Duration"))
+            Assert.Equal("AO-07 is due to make a pass with a maximum elevation of " & row(3) & " degrees", stored(n)("Body"))
+        Next
     End Sub
 
 End Class

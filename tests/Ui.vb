@@ -53,6 +53,22 @@ Friend Module Ui
         GetType(Control).GetMethod("OnClick", Hidden).Invoke(control, {EventArgs.Empty})
     End Sub
 
+    ''' <summary>
+    ''' Runs action and returns the items the device saved meanwhile, each as its kind and Oid
+    ''' ("Kind") and its properties.
+    ''' </summary>
+    Public Function Saved(ByVal action As Action) As List(Of Dictionary(Of String, String))
+        Dim log = IO.Path.GetTempFileName()
+        Environment.SetEnvironmentVariable("DEVICE_STORE_LOG", log)
+        Try
+            action()
+            Return IO.File.ReadAllLines(log).Select(Function(line) ("Kind=" & line).Split(ControlChars.Tab).ToDictionary(Function(p) p.Split("="c)(0), Function(p) p.Substring(p.IndexOf("="c) + 1))).ToList()
+        Finally
+            Environment.SetEnvironmentVariable("DEVICE_STORE_LOG", Nothing)
+            IO.File.Delete(log)
+        End Try
+    End Function
+
     Public Sub Menu(ByVal form As Form, ByVal text As String)
         form.Menu.MenuItems.Cast(Of MenuItem).First(Function(m) m.Text = text).PerformClick()
     End Sub

@@ -34,8 +34,11 @@ typedef struct Obj {
     int nprops;
     uint16_t **names; /* an appointment's recipients */
     int nnames;
-    struct Obj *owner; /* the item a pattern, recipient list or exception belongs to */
+    struct Obj *owner; /* the item a pattern, recipient list or occurrence belongs to */
     uint16_t *text;
+    Prop *exc; /* an appointment's exceptions: original date (d), deleted (i) */
+    int nexc;
+    double original; /* an occurrence's original start */
 } Obj;
 
 void *LocalAlloc(int32_t flags, int32_t bytes);
@@ -51,3 +54,5 @@ uint16_t *u16from8(const char *s);
 double ole_now(void);
 int32_t item_save(Obj *o);
 int32_t item_delete(Obj *o);
+Obj *copy(Obj *o);
+void add_exception(Obj *o, double original, int deleted);

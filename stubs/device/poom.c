@@ -107,6 +107,7 @@ int32_t PocketOutlook_ReleaseCOMPtr(Obj *o)
         free(o->names[n]);
     free(o->props);
     free(o->names);
+    free(o->exc);
     free(o->text);
     if (o->owner)
         PocketOutlook_ReleaseCOMPtr(o->owner);
@@ -251,6 +252,11 @@ static void write_item(FILE *f, Obj *o, const char *sep)
 
 int32_t item_save(Obj *o)
 {
+    if (o->owner) { /* a changed occurrence */
+        add_exception(o->owner, o->original, 0);
+        o->dirty = 0;
+        return S_OK;
+    }
     int created = o->oid == 0;
     if (created) {
         o->oid = ++lastOid;
@@ -269,6 +275,10 @@ int32_t item_save(Obj *o)
 
 int32_t item_delete(Obj *o)
 {
+    if (o->owner) { /* a deleted occurrence */
+        add_exception(o->owner, o->original, 1);
+        return S_OK;
+    }
     for (int n = 0; n < nstore; n++)
         if (store[n] == o) {
             memmove(&store[n], &store[n + 1], (nstore - n - 1) * sizeof(Obj *));
@@ -281,7 +291,7 @@ int32_t item_delete(Obj *o)
 }
 
 /* A copy keeps every property and is new: no Oid until it is saved. */
-static Obj *copy(Obj *o)
+Obj *copy(Obj *o)
 {
     Obj *c = make(o->kind);
     c->folder = o->folder;
@@ -674,3 +684,42 @@ INT_PROP(ICity, Longitude)
 INT_PROP(ICity, Latitude)
 INT_PROP(ICity, TimezoneIndex)
 INT_GET(ICity, InROM)
+
+/* ---- infrared: the port is a loopback, so what is sent comes back in ---- */
+
+static Obj **outbox, **port;
+static int noutbox, nport;
+
+int32_t IFolder_AddItemToInfraredFolder(Obj *folder, int32_t type, Obj *item)
+{
+    (void)folder;
+    if (type != item->kind)
+        return E_INVALIDARG;
+    outbox = realloc(outbox, (noutbox + 1) * sizeof(Obj *));
+    outbox[noutbox++] = copy(item);
+    return S_OK;
+}
+
+int32_t IFolder_SendToInfrared(Obj *folder)
+{
+    (void)folder;
+    port = realloc(port, (nport + noutbox) * sizeof(Obj *));
+    memcpy(&port[nport], outbox, noutbox * sizeof(Obj *));
+    nport += noutbox;
+    noutbox = 0;
+    return S_OK;
+}
+
+/* Items beamed in are added to the store as new items. */
+int32_t IPOutlookApp_ReceiveFromInfrared(Obj *app)
+{
+    (void)app;
+    for (int n = 0; n < nport; n++) {
+        item_save(port[n]);
+        printf("Received %s %d\n", kind_name(port[n]->kind), port[n]->oid);
+        PocketOutlook_ReleaseCOMPtr(port[n]);
+    }
+    fflush(stdout);
+    nport = 0;
+    return S_OK;
+}

@@ -427,6 +427,33 @@ Namespace Poom
         End Property
 
         ''' <summary>
+        ''' The appointment's changed and deleted occurrences. A task's pattern has none.
+        ''' </summary>
+        Public ReadOnly Property Exceptions() As RecurrenceExceptionCollection
+            Get
+                If myAppointment Is Nothing Then
+                    Throw New NotSupportedException(Core.GetExceptionString("Pattern_NotSupportedForTask", "Exceptions"))
+                End If
+                Dim pIExceptions As IntPtr = IntPtr.Zero
+                Core.CheckHResult(IRecurrencePattern_get_Exceptions(Me.ComPointer, pIExceptions))
+                Return New RecurrenceExceptionCollection(myApplication, myAppointment, pIExceptions)
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The occurrence on the given date. Saving it records a changed occurrence, deleting it a
+        ''' deleted one.
+        ''' </summary>
+        Public Function GetOccurrence(ByVal [date] As DateTime) As Appointment
+            If myAppointment Is Nothing Then
+                Throw New NotSupportedException(Core.GetExceptionString("Pattern_NotSupportedForTask", "GetOccurrence"))
+            End If
+            Dim pIAppointment As IntPtr = IntPtr.Zero
+            Core.CheckHResult(IRecurrencePattern_GetOccurrence(Me.ComPointer, Core.DateTimeToOleDate([date]), pIAppointment))
+            Return New Appointment(myApplication, pIAppointment)
+        End Function
+
+        ''' <summary>
         ''' Checks the whole pattern as one unit, since the individual setters only check single
         ''' values. Each property read here is its own native call. For a task, StartTime and
         ''' EndTime both read as DateTime.MinValue, so the first comparison always passes.

@@ -30,6 +30,19 @@ Namespace Poom
             End Get
         End Property
 
+        ''' <summary>
+        ''' Puts the item in the folder; SendToInfrared sends what the folder holds.
+        ''' </summary>
+        Public Sub AddItem(ByVal item As OutlookItem)
+            Argument.VerifyNotNull("item", item)
+
+            Dim type As ItemType = ItemType.City
+            If TypeOf item Is Appointment Then type = ItemType.Appointment
+            If TypeOf item Is Contact Then type = ItemType.Contact
+            If TypeOf item Is Task Then type = ItemType.Task
+            Core.CheckHResult(IFolder_AddItemToInfraredFolder(Me.ComPointer, type, item.ComPointer))
+        End Sub
+
         Public Sub SendToInfrared()
             Core.CheckHResult(IFolder_SendToInfrared(Me.ComPointer))
         End Sub

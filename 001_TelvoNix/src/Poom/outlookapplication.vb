@@ -192,6 +192,27 @@ Namespace Poom
             Return New Folder(Me, folderPtr)
         End Function
 
+        ''' <summary>
+        ''' The time zone with the given index, as City.TimeZoneIndex gives it.
+        ''' </summary>
+        Public Function GetTimeZoneFromIndex(ByVal index As Integer) As TimeZone
+            If meIsDisposed Then Throw New ObjectDisposedException(Me.GetType.Name)
+
+            Dim timeZonePtr As IntPtr = IntPtr.Zero
+            Core.CheckHResult(IPOutlookApp_GetTimeZoneFromIndex(Me.ComPointer, index, timeZonePtr))
+            Return New OutlookTimeZone(Me, timeZonePtr)
+        End Function
+
+        Public ReadOnly Property Infrared() As InfraredFolder
+            Get
+                If meIsDisposed Then Throw New ObjectDisposedException(Me.GetType.Name)
+
+                Dim folderPtr As IntPtr = IntPtr.Zero
+                Core.CheckHResult(IPOutlookApp_GetDefaultFolder(Me.ComPointer, DefaultFolder.Infrared, folderPtr))
+                Return New InfraredFolder(Me, folderPtr)
+            End Get
+        End Property
+
         Public ReadOnly Property Calendar() As Folder    'property
             Get
                 If meIsDisposed Then Throw New ObjectDisposedException(Me.GetType.Name)
