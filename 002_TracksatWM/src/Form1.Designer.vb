@@ -6,8 +6,11 @@ Partial Class Form1
     End Sub
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then components.Dispose()
         MyBase.Dispose(disposing)
     End Sub
+
+    Private components As System.ComponentModel.IContainer
 
     Friend WithEvents MainMenu1 As System.Windows.Forms.MainMenu
     Private WithEvents MenuItem1 As System.Windows.Forms.MenuItem
@@ -24,7 +27,8 @@ Partial Class Form1
         Me.MainMenu1 = New System.Windows.Forms.MainMenu
         Me.MenuItem1 = New System.Windows.Forms.MenuItem
         Me.MenuItem2 = New System.Windows.Forms.MenuItem
-        Me.Timer1 = New System.Windows.Forms.Timer
+        Me.components = New System.ComponentModel.Container
+        Me.Timer1 = New System.Windows.Forms.Timer(Me.components)
         Me.Label1 = New System.Windows.Forms.Label
         Me.Label2 = New System.Windows.Forms.Label
         Me.Label3 = New System.Windows.Forms.Label

@@ -4,7 +4,11 @@
 
 #define ERROR_FILE_NOT_FOUND 2
 #define ERROR_NOT_ENOUGH_MEMORY 8
+#define ERROR_INVALID_HANDLE 6
 #define ERROR_INVALID_PARAMETER 87
+#define DB_CEOID_CREATED 0x401
+#define DB_CEOID_RECORD_DELETED 0x403
+#define DB_CEOID_CHANGED 0x406
 
 #define S_OK 0
 #define E_FAIL ((int32_t)0x80004005)
@@ -42,6 +46,8 @@ typedef struct Obj {
 } Obj;
 
 void *LocalAlloc(int32_t flags, int32_t bytes);
+void *LocalFree(void *mem);
+void notify(Obj *o, int32_t type);
 Obj *make(int kind);
 Obj *addref(Obj *o);
 int32_t PocketOutlook_ReleaseCOMPtr(Obj *o);

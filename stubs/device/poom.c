@@ -255,6 +255,7 @@ int32_t item_save(Obj *o)
     if (o->owner) { /* a changed occurrence */
         add_exception(o->owner, o->original, 0);
         o->dirty = 0;
+        notify(o->owner, DB_CEOID_CHANGED);
         return S_OK;
     }
     int created = o->oid == 0;
@@ -264,6 +265,7 @@ int32_t item_save(Obj *o)
         store[nstore++] = addref(o);
     }
     o->dirty = 0;
+    notify(o, created ? DB_CEOID_CREATED : DB_CEOID_CHANGED);
     const char *log = getenv("DEVICE_STORE_LOG");
     FILE *f = log ? fopen(log, "a") : NULL;
     if (f) {
@@ -277,12 +279,14 @@ int32_t item_delete(Obj *o)
 {
     if (o->owner) { /* a deleted occurrence */
         add_exception(o->owner, o->original, 1);
+        notify(o->owner, DB_CEOID_CHANGED);
         return S_OK;
     }
     for (int n = 0; n < nstore; n++)
         if (store[n] == o) {
             memmove(&store[n], &store[n + 1], (nstore - n - 1) * sizeof(Obj *));
             nstore--;
+            notify(o, DB_CEOID_RECORD_DELETED);
             o->oid = 0;
             PocketOutlook_ReleaseCOMPtr(o);
             return S_OK;
