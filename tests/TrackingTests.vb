@@ -43,6 +43,9 @@ Public Class TrackingTests
                    Ui.Ctl(Of ComboBox)(f, "ComboBox1").SelectedIndex = 0
                    utc = Rows(list)
                    Ui.Ctl(Of Button)(f, "Button3").PerformClick()
+                   ' The user opens and closes the days list after Reset: no scan runs again.
+                   Ui.Ctl(Of ComboBox)(f, "ComboBox1").DroppedDown = True
+                   Ui.Ctl(Of ComboBox)(f, "ComboBox1").DroppedDown = False
                    afterReset = list.Items.Count + list.Columns.Count
                    Ui.Click(Ui.Ctl(Of CheckBox)(f, "CheckBox1"))
                    Ui.Ctl(Of ComboBox)(f, "ComboBox1").SelectedIndex = 0

@@ -4,6 +4,7 @@ Public Class Form3
     Public Sub Combo_Load()
         Dim i As Integer
         ComboBox1.Items.Clear()
+        ComboBox1.Text = ""
         For i = 1 To 7
             ComboBox1.Items.Add(i)
         Next i
