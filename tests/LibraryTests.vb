@@ -88,14 +88,14 @@ Public Class LibraryTests
     Public Sub TaskIsSavedReadCopiedAndDeleted()
         Using app As New OutlookApplication()
             Dim task = Added(Of Task)(app.Tasks)
-            task.Subject = "Check AO-07 beacon"
+            task.Subject = "Café"
             task.StartDate = New Date(2026, 12, 20, 8, 0, 0)
             task.DueDate = New Date(2026, 12, 21, 8, 0, 0)
             task.ReminderTime = New Date(2026, 12, 19, 8, 0, 0)
             task.Importance = Importance.High
             task.Save()
             task.Display()
-            Assert.Equal("Check AO-07 beacon", task.Subject)
+            Assert.Equal("Café", task.Subject)
             Assert.Equal(Importance.High, task.Importance)
             Assert.Equal(Nothing, task.DateCompleted)
             task.Complete = True
@@ -110,17 +110,17 @@ Public Class LibraryTests
     Public Sub CityIsSavedReadCopiedAndDeleted()
         Using app As New OutlookApplication()
             Dim city = Added(Of City)(app.Cities)
-            city.Name = "Dunedin"
+            city.Name = "Taupō"
             city.Country = "New Zealand"
-            city.Latitude = -4587
-            city.Longitude = 17050
-            city.AirportCode = "DUD"
+            city.Latitude = -3869
+            city.Longitude = 17608
+            city.AirportCode = "TUO"
             city.Save()
-            Assert.Equal({"Dunedin", "New Zealand", "DUD"}, {city.Name, city.Country, city.AirportCode})
-            Assert.Equal({-4587, 17050}, {city.Latitude, city.Longitude})
+            Assert.Equal({"Taupō", "New Zealand", "TUO"}, {city.Name, city.Country, city.AirportCode})
+            Assert.Equal({-3869, 17608}, {city.Latitude, city.Longitude})
             Assert.False(city.InRom)
             Dim copy = CType(city.Copy(), City)
-            Assert.Equal("Dunedin", copy.ToString())
+            Assert.Equal("Taupō", copy.ToString())
             city.Delete()
             Assert.Throws(Of ArgumentOutOfRangeException)(Sub() city.Latitude = 9001)
         End Using

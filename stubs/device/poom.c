@@ -48,7 +48,7 @@ uint16_t *u16dup(const uint16_t *s)
     return d;
 }
 
-/* UTF-8 (from the VBByRefStr setters) to UTF-16. */
+/* UTF-8 (from Ansi Declares and the stand-in's own text) to UTF-16. */
 uint16_t *u16from8(const char *s)
 {
     size_t n = strlen(s), k = 0;
@@ -459,13 +459,14 @@ int32_t IPOutlookItemCollection_Add(Obj *items, Obj **item)
     int32_t T##_get_##N(Obj *o, double *v) { *v = getd(o, #N); return S_OK; }
 #define DATE_PROP(T, N) DATE_GET(T, N) \
     int32_t T##_put_##N(Obj *o, double *v) { return putd(o, #N, *v); }
-/* Unicode Declares hand over a pointer to the UTF-16 string, VBByRefStr a UTF-8 buffer. */
+/* ByRef Unicode Declares hand over a pointer to the pointer to the UTF-16 string, ByVal LPWStr
+ * parameters the pointer itself. */
 #define WSTR_PROP(T, N) \
     int32_t T##_get_##N(Obj *o, uint16_t **v) { return gets16(o, #N, v); } \
     int32_t T##_put_##N(Obj *o, uint16_t **v) { return puts16(o, #N, u16dup(*v)); }
-#define ASTR_PROP(T, N) \
+#define LPWSTR_PROP(T, N) \
     int32_t T##_get_##N(Obj *o, uint16_t **v) { return gets16(o, #N, v); } \
-    int32_t T##_put_##N(Obj *o, const char *v) { return puts16(o, #N, u16from8(v)); }
+    int32_t T##_put_##N(Obj *o, const uint16_t *v) { return puts16(o, #N, u16dup(v)); }
 #define ITEM_OPS(T) \
     int32_t T##_Save(Obj *o) { return item_save(o); } \
     int32_t T##_Delete(Obj *o) { return item_delete(o); } \
@@ -655,10 +656,10 @@ WSTR_PROP(IContact, YomiLastName)
 
 /* Tasks: completing one dates it today. */
 SHOWN_ITEM_OPS(ITask)
-ASTR_PROP(ITask, Subject)
-ASTR_PROP(ITask, Categories)
-ASTR_PROP(ITask, Body)
-ASTR_PROP(ITask, ReminderSoundFile)
+LPWSTR_PROP(ITask, Subject)
+LPWSTR_PROP(ITask, Categories)
+LPWSTR_PROP(ITask, Body)
+LPWSTR_PROP(ITask, ReminderSoundFile)
 DATE_PROP(ITask, StartDate)
 DATE_PROP(ITask, DueDate)
 DATE_PROP(ITask, ReminderTime)
@@ -679,11 +680,11 @@ int32_t ITask_put_Complete(Obj *o, int32_t complete)
 
 /* Cities: none of them is in ROM here. */
 ITEM_OPS(ICity)
-ASTR_PROP(ICity, Name)
-ASTR_PROP(ICity, Country)
-ASTR_PROP(ICity, AirportCode)
-ASTR_PROP(ICity, CountryPhoneCode)
-ASTR_PROP(ICity, AreaCode)
+LPWSTR_PROP(ICity, Name)
+LPWSTR_PROP(ICity, Country)
+LPWSTR_PROP(ICity, AirportCode)
+LPWSTR_PROP(ICity, CountryPhoneCode)
+LPWSTR_PROP(ICity, AreaCode)
 INT_PROP(ICity, Longitude)
 INT_PROP(ICity, Latitude)
 INT_PROP(ICity, TimezoneIndex)

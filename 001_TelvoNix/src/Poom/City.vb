@@ -38,7 +38,7 @@ Namespace Poom
         End Function
 
         <DllImport("poomlib.dll", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _
-        Private Shared Function ICity_put_AirportCode(ByVal self As IntPtr, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef zAirportCode As String) As Int32
+        Private Shared Function ICity_put_AirportCode(ByVal self As IntPtr, <MarshalAs(UnmanagedType.LPWStr)> ByVal zAirportCode As String) As Int32
         End Function
 
         <DllImport("poomlib.dll", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _
@@ -46,7 +46,7 @@ Namespace Poom
         End Function
 
         <DllImport("poomlib.dll", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _
-        Private Shared Function ICity_put_CountryPhoneCode(ByVal self As IntPtr, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef zCountryPhoneCode As String) As Int32
+        Private Shared Function ICity_put_CountryPhoneCode(ByVal self As IntPtr, <MarshalAs(UnmanagedType.LPWStr)> ByVal zCountryPhoneCode As String) As Int32
         End Function
 
         <DllImport("poomlib.dll", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _
@@ -54,7 +54,7 @@ Namespace Poom
         End Function
 
         <DllImport("poomlib.dll", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _
-        Private Shared Function ICity_put_AreaCode(ByVal self As IntPtr, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef zAreaCode As String) As Int32
+        Private Shared Function ICity_put_AreaCode(ByVal self As IntPtr, <MarshalAs(UnmanagedType.LPWStr)> ByVal zAreaCode As String) As Int32
         End Function
 
         <DllImport("poomlib.dll", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _
@@ -62,7 +62,7 @@ Namespace Poom
         End Function
 
         <DllImport("poomlib.dll", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _
-        Private Shared Function ICity_put_Name(ByVal self As IntPtr, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef zName As String) As Int32
+        Private Shared Function ICity_put_Name(ByVal self As IntPtr, <MarshalAs(UnmanagedType.LPWStr)> ByVal zName As String) As Int32
         End Function
 
         <DllImport("poomlib.dll", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _
@@ -70,7 +70,7 @@ Namespace Poom
         End Function
 
         <DllImport("poomlib.dll", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _
-        Private Shared Function ICity_put_Country(ByVal self As IntPtr, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef zCountry As String) As Int32
+        Private Shared Function ICity_put_Country(ByVal self As IntPtr, <MarshalAs(UnmanagedType.LPWStr)> ByVal zCountry As String) As Int32
         End Function
 
         <DllImport("poomlib.dll", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _

@@ -20,10 +20,10 @@ Namespace Poom
         End Function
 
         ''' <summary>
-        ''' String setters pass the value ByRef as VBByRefStr.
+        ''' String setters pass the value ByVal as LPWStr, a pointer to its UTF-16 characters.
         ''' </summary>
         <DllImport("poomlib.dll", CharSet:=CharSet.Ansi, ExactSpelling:=True, SetLastError:=True)> _
-        Private Shared Function ITask_put_Subject(ByVal self As IntPtr, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef bstrSubject As String) As Integer
+        Private Shared Function ITask_put_Subject(ByVal self As IntPtr, <MarshalAs(UnmanagedType.LPWStr)> ByVal bstrSubject As String) As Integer
         End Function
 
         <DllImport("poomlib.dll", CharSet:=CharSet.Ansi, ExactSpelling:=True, SetLastError:=True)> _
@@ -31,7 +31,7 @@ Namespace Poom
         End Function
 
         <DllImport("poomlib.dll", CharSet:=CharSet.Ansi, ExactSpelling:=True, SetLastError:=True)> _
-        Private Shared Function ITask_put_Categories(ByVal self As IntPtr, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef bstrCategories As String) As Integer
+        Private Shared Function ITask_put_Categories(ByVal self As IntPtr, <MarshalAs(UnmanagedType.LPWStr)> ByVal bstrCategories As String) As Integer
         End Function
 
         ''' <summary>
@@ -110,7 +110,7 @@ Namespace Poom
         End Function
 
         <DllImport("poomlib.dll", CharSet:=CharSet.Ansi, ExactSpelling:=True, SetLastError:=True)> _
-        Private Shared Function ITask_put_ReminderSoundFile(ByVal self As IntPtr, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef bstrReminderSoundFile As String) As Integer
+        Private Shared Function ITask_put_ReminderSoundFile(ByVal self As IntPtr, <MarshalAs(UnmanagedType.LPWStr)> ByVal bstrReminderSoundFile As String) As Integer
         End Function
 
         <DllImport("poomlib.dll", CharSet:=CharSet.Ansi, ExactSpelling:=True, SetLastError:=True)> _
@@ -134,7 +134,7 @@ Namespace Poom
         End Function
 
         <DllImport("poomlib.dll", CharSet:=CharSet.Ansi, ExactSpelling:=True, SetLastError:=True)> _
-        Private Shared Function ITask_put_Body(ByVal self As IntPtr, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef bstrBody As String) As Integer
+        Private Shared Function ITask_put_Body(ByVal self As IntPtr, <MarshalAs(UnmanagedType.LPWStr)> ByVal bstrBody As String) As Integer
         End Function
 
         ''' <summary>
