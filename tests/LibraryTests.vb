@@ -170,6 +170,9 @@ Public Class LibraryTests
             Refused(Of InvalidOperationException)("The reminder cannot be after the start date.", Sub() task.Save())
             task.ReminderTime = New Date(2026, 10, 1)
             Refused(Of InvalidOperationException)("The reminder cannot be more than 45 days before the StartDate.", Sub() task.Save())
+            task.DueDate = Nothing
+            task.ReminderTime = New Date(2026, 12, 8)
+            task.Save()
         End Using
     End Sub
 

@@ -47,7 +47,8 @@ Public Class ReachedPartsTests
             city.TimeZoneIndex = 1
             Dim nz = app.GetTimeZoneFromIndex(city.TimeZoneIndex)
             Assert.Equal({"New Zealand Standard Time", "New Zealand Daylight Time"}, {nz.StandardName, nz.DaylightName})
-            Assert.Equal(TimeSpan.FromHours(12), nz.GetUtcOffset(Date.Now))
+            Assert.Equal(TimeSpan.FromHours(12), nz.GetUtcOffset(New Date(2026, 7, 1)))
+            Assert.Equal(TimeSpan.FromHours(13), nz.GetUtcOffset(New Date(2026, 12, 15)))
             ' Daylight time begins on the last Sunday of September, found as its fifth week.
             Dim changes = nz.GetDaylightChanges(2026)
             Assert.Equal(New Date(2026, 9, 27, 2, 0, 0), changes.Start)

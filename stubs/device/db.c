@@ -41,12 +41,20 @@ static Watch *watches;
 static MSG *queue;
 static int nwatches, nqueue, lastHandle;
 
-void *CeOpenDatabaseEx(void *guid, int32_t *oid, const char *name, int32_t propid, int32_t flags,
+/* Whether a UTF-16 name is the same text as an ASCII one. */
+static int same_name(const uint16_t *name, const char *ascii)
+{
+    while (*ascii && *name == (unsigned char)*ascii)
+        name++, ascii++;
+    return *name == 0 && *ascii == 0;
+}
+
+void *CeOpenDatabaseEx(void *guid, int32_t *oid, const uint16_t *name, int32_t propid, int32_t flags,
                        CENOTIFYREQUEST *request)
 {
     (void)guid, (void)propid, (void)flags;
     for (int kind = 1; kind <= 3; kind++)
-        if (strcmp(name, databases[kind - 1]) == 0) {
+        if (same_name(name, databases[kind - 1])) {
             *oid = kind;
             watches = realloc(watches, (nwatches + 1) * sizeof(Watch));
             watches[nwatches++] = (Watch){++lastHandle, kind, request->hwnd, request->dwParam};

@@ -577,6 +577,7 @@ Partial Public NotInheritable Class Appointment
         result = blob.GetData()
       Finally
         blob.Dispose()
+        MemoryBlock.Free(pBlob)
       End Try
       Return result
     End Get
@@ -584,10 +585,13 @@ Partial Public NotInheritable Class Appointment
     Set(ByVal value As Byte())
       Argument.VerifyNotNull("value", value)
       ' The byte array is copied into a native block whose base address is handed to the native
-      ' setter. The block is freed once the call returns.
+      ' setter. The block is freed once the call returns, whether or not it failed.
       Dim blockContainingInk As MemoryBlock = ByteArrayToBlobBlock(value)
-      CheckHResult(IAppointment_put_BodyInk(ComPointer, blockContainingInk.BaseAddress))
-      blockContainingInk.Free()
+      Try
+        CheckHResult(IAppointment_put_BodyInk(ComPointer, blockContainingInk.BaseAddress))
+      Finally
+        blockContainingInk.Free()
+      End Try
     End Set
   End Property
 

@@ -1373,6 +1373,7 @@ Namespace Poom
 					Return blob.GetData()
 				Finally
 					blob.Dispose()
+					MemoryBlock.Free(pBlobContent)
 				End Try
 			End Get
 			Set(ByVal value As Byte())
@@ -1383,10 +1384,13 @@ Namespace Poom
 				Dim memblock As MemoryBlock = Core.ByteArrayToBlobBlock(value)
 				
 				' Set the property
-				Core.CheckHResult(IContact_put_BodyInk(ComPointer, memblock.BaseAddress))
 				' The memory block has to stay valid for the whole native call, so it is freed
 				' only after put_BodyInk has returned.
-				memblock.Free()
+				Try
+					Core.CheckHResult(IContact_put_BodyInk(ComPointer, memblock.BaseAddress))
+				Finally
+					memblock.Free()
+				End Try
 			End Set
 		End Property	
 		

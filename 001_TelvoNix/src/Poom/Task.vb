@@ -388,6 +388,7 @@ Namespace Poom
                 Return result
             End Get
             Set(ByVal value As String)
+                Argument.VerifyNotNull("value", value)
                 ' 61440 = 60 × 1024, which is why the message reports 60.
                 If value.Length > 61440 Then
                     Throw New ArgumentOutOfRangeException(Core.GetExceptionString("Common_DataOutOfRange", "Body", 60))
@@ -410,14 +411,18 @@ Namespace Poom
                     Return blob.GetData()
                 Finally
                     blob.Dispose()
+                    WindowsMobile.InteropServices.MemoryBlock.Free(blobStructPtr)
                 End Try
             End Get
             Set(ByVal value As Byte())
                 ' The block must stay allocated until put_BodyInk returns, and only then is it
                 ' freed.
                 Dim dataBlock As WindowsMobile.InteropServices.MemoryBlock = Core.ByteArrayToBlobBlock(value)
-                Core.CheckHResult(ITask_put_BodyInk(ComPointer, dataBlock.BaseAddress))
-                dataBlock.Free()
+                Try
+                    Core.CheckHResult(ITask_put_BodyInk(ComPointer, dataBlock.BaseAddress))
+                Finally
+                    dataBlock.Free()
+                End Try
             End Set
         End Property
 
@@ -459,7 +464,7 @@ Namespace Poom
             ' check if both start date and due date are set
             If taskStart <> Nothing Then
                 ' Check that the startdate is before the duedate
-                If Me.DueDate < taskStart Then
+                If taskDue <> Nothing AndAlso taskDue < taskStart Then
                     ' Both start and due set with due earlier than start: the task is rejected.
                     Throw New InvalidOperationException(Core.GetExceptionString("Common_EndBeforeStart", "Task", _
                         "DueDate", "StartDate"))

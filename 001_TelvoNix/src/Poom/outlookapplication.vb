@@ -272,8 +272,9 @@ Namespace Poom
                         Core.CheckHResult(result)
                     End If
                 Finally
-                    ' ReleaseCOMObj
+                    ' ReleaseCOMObj, once: a second Logoff after a failing one finds no pointer.
                     Core.ReleaseComPtr(Me.ComPointer)
+                    myIPOutlookApp = IntPtr.Zero
                 End Try
             End If
 
@@ -282,6 +283,7 @@ Namespace Poom
 
         Protected Overrides Sub Finalize()
             ' Do not change this code.  Put cleanup code in Dispose(ByVal disposing As Boolean).
+            Dispose(False)
             MyBase.Finalize()
         End Sub
 

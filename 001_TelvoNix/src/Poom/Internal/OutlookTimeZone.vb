@@ -57,10 +57,11 @@ Namespace Poom.Internal
         End Function
 
         ''' <summary>
-        ''' The time argument is not used; the result is the base bias negated. Example: a bias of
-        ''' 300 minutes gives -05:00.
+        ''' The base bias negated, plus the daylight delta when time falls in daylight time.
+        ''' Example: a bias of 300 minutes gives -05:00, and -04:00 in summer with a delta of 1 hour.
         ''' </summary>
         Public Overrides Function GetUtcOffset(ByVal time As DateTime) As TimeSpan
+            If IsDaylightSavingTime(time) Then Return CoreBias.Negate.Add(GetDaylightChanges(time.Year).Delta)
             Return CoreBias.Negate
         End Function
 

@@ -10,7 +10,7 @@ Namespace WindowsMobile.Data
     ''' events are raised on the thread that owns the window, and only while that thread pumps
     ''' messages.
     ''' </summary>
-    Friend NotInheritable Class DBNotificator : Inherits MessageWindow
+    Friend NotInheritable Class DBNotificator : Inherits MessageWindow : Implements IDisposable
 
         Public Event ChangeNotify As DBNotifyEventHandler
         Public Event CreateNotify As DBNotifyEventHandler
@@ -86,14 +86,14 @@ Namespace WindowsMobile.Data
         ' HANDLE CeOpenDatabaseEx(PCEGUID pceguid, CEOID *poid, LPWSTR lpszName, CEPROPID propid, DWORD dwFlags, CENOTIFYREQUEST *pReq)
         <DllImport("coredll", _
                    EntryPoint:="CeOpenDatabaseEx", _
-                   CharSet:=CharSet.Ansi, _
+                   CharSet:=CharSet.Unicode, _
                    SetLastError:=True, _
                    ExactSpelling:=True)> _
         Private Shared Function CeOpenDatabaseEx( _
                         ByVal pceguid As IntPtr, _
                         ByRef poid As Int32, _
-                        <MarshalAs(UnmanagedType.VBByRefStr)> _
-                        ByRef lpszName As String, _
+                        <MarshalAs(UnmanagedType.LPWStr)> _
+                        ByVal lpszName As String, _
                         ByVal propid As Int32, _
                         ByVal dwFlags As Int32, _
                         ByVal pReq As IntPtr) As IntPtr
@@ -170,7 +170,9 @@ Namespace WindowsMobile.Data
                 guidBlock.Free()
             End Try
             ' No NotifyInfo owns the request block yet, so every failing path frees it here.
-            If falseOnNotFound AndAlso ApiHelper.GetLastError() = ApiError.FileNotFound Then
+            ' Only a failed open (a zero or -1 handle) counts, since the last error may be stale.
+            If falseOnNotFound AndAlso (info.DBHandle.Equals(IntPtr.Zero) OrElse info.DBHandle.Equals(New IntPtr(-1))) AndAlso _
+                ApiHelper.GetLastError() = ApiError.FileNotFound Then
                 requestBlock.Free()
                 Return False
             End If
@@ -184,8 +186,13 @@ Namespace WindowsMobile.Data
             info.Request = requestBlock
 
             ' Adding a name that is already watched, or one whose hash code matches a watched
-            ' name, throws from ListDictionary.Add.
-            Me.myNotifyInfos.Add(dbName.GetHashCode, info)
+            ' name, throws from ListDictionary.Add, after closing the handle just opened.
+            Try
+                Me.myNotifyInfos.Add(dbName.GetHashCode, info)
+            Catch e As Exception
+                info.Dispose()
+                Throw e
+            End Try
 
             Return True
         End Function
@@ -226,7 +233,7 @@ Namespace WindowsMobile.Data
         ''' <summary>
         ''' Closes every watched handle and frees its request before the window is destroyed.
         ''' </summary>
-        Public Overloads Sub Dispose()
+        Public Overloads Sub Dispose() Implements IDisposable.Dispose
             Dim de As DictionaryEntry
             Dim de1 As IDictionaryEnumerator = Me.myNotifyInfos.GetEnumerator
 

@@ -6,6 +6,7 @@ Namespace WindowsMobile.Data
     ''' Field order matches the native property value: id, length, flags, then an 8-byte value union
     ''' read as two Int32. Filled only through Marshal.PtrToStructure.
     ''' </summary>
+    <StructLayout(LayoutKind.Sequential)> _
     Friend Class DBProperty
         Private Const CEVT_I2 As Int32 = 2
         Private Const CEVT_UI2 As Int32 = 18
@@ -50,11 +51,12 @@ Namespace WindowsMobile.Data
                     Case DBPropertyType.FileTime
                         Throw New NotSupportedException
                     Case DBPropertyType.Int16, DBPropertyType.UInt16
-                        Return CType(Me.myValue1 And &HFFFF, Int16)
+                        Return BitConverter.ToInt16(BitConverter.GetBytes(Me.myValue1), 0)
                     Case DBPropertyType.Int32, DBPropertyType.UInt32
                         Return Me.myValue1
                     Case DBPropertyType.Int64
-                        Return CType(Me.myValue1, Int64) << 8 + Me.myValue2
+                        ' Code 5 is an 8-byte double, its low half first.
+                        Return BitConverter.Int64BitsToDouble((CType(Me.myValue2, Int64) << 32) Or (Me.myValue1 And &HFFFFFFFFL))
                     Case DBPropertyType.String
                         ' For a string, the first half holds a pointer to a null-terminated UTF-16
                         ' string.

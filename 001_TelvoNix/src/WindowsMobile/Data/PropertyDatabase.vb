@@ -72,12 +72,12 @@ Namespace WindowsMobile.Data
             End If
 
             ' Querying props of current record
-            Dim props() As DBProperty = New DBProperty(returnedBufferSize \ structSize - 1) {}
+            Dim propsCount As Int32 ' receives the number of properties read
             ' Passes the size back in so the second call fills this block in place.
             Dim buffer As New MemoryBlock(returnedBufferSize)
             Dim ptr As IntPtr
             ' On success this call returns the record's oid, and zero on failure.
-            oid = Native.CeReadRecordPropsEx(myDBHandle, 0, 0, IntPtr.Zero, buffer.BaseAddress, returnedBufferSize, IntPtr.Zero)
+            oid = Native.CeReadRecordPropsEx(myDBHandle, 0, propsCount, IntPtr.Zero, buffer.BaseAddress, returnedBufferSize, IntPtr.Zero)
             If oid = 0 Then
                 Dim errorCode As ApiError = ApiHelper.GetLastError()
                 ' Uses the same end-of-data rule as the probe call.
@@ -87,6 +87,9 @@ Namespace WindowsMobile.Data
                     ApiHelper.ThrowException(errorCode)
                 End If
             End If
+            ' The strings and blobs follow the properties in the buffer, so only the count read
+            ' tells how many properties there are.
+            Dim props() As DBProperty = New DBProperty(propsCount - 1) {}
             ptr = buffer.BaseAddress
             For i As Integer = 0 To props.Length - 1
                 props(i) = CType(Marshal.PtrToStructure(ptr, GetType(DBProperty)), DBProperty)
@@ -202,6 +205,7 @@ Namespace WindowsMobile.Data
         Public Sub Dispose() Implements IDisposable.Dispose
             ' Releasing unmanaged resources
             Native.CloseHandle(myDBHandle)
+            GC.SuppressFinalize(Me)
         End Sub
 
         Protected Overloads Overrides Sub Finalize()
@@ -227,14 +231,14 @@ Namespace WindowsMobile.Data
             ' HANDLE CeOpenDatabaseEx(PCEGUID pceguid, CEOID *poid, LPWSTR lpszName, CEPROPID propid, DWORD dwFlags, CENOTIFYREQUEST *pReq)
             <DllImport("coredll", _
                        EntryPoint:="CeOpenDatabaseEx", _
-                       CharSet:=CharSet.Ansi, _
+                       CharSet:=CharSet.Unicode, _
                        SetLastError:=True, _
                        ExactSpelling:=True)> _
             Public Shared Function CeOpenDatabaseEx( _
                               ByRef pceguid As CEGuid, _
                               ByRef poid As Int32, _
-                              <MarshalAs(UnmanagedType.VBByRefStr)> _
-                              ByRef lpszName As String, _
+                              <MarshalAs(UnmanagedType.LPWStr)> _
+                              ByVal lpszName As String, _
                               ByVal propid As Int32, _
                               ByVal dwFlags As Int32, _
                               ByVal pReq As IntPtr) As IntPtr

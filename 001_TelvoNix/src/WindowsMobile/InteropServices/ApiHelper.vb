@@ -34,7 +34,7 @@ Namespace WindowsMobile.InteropServices
         ''' ExternalException with the code in hex, e.g. 1234 reads "Error code: 0x4D2".
         ''' </summary>
         Private Shared Function GetExceptionForError(ByVal code As ApiError) As Exception
-            Dim errorCode As ApiError = ApiHelper.GetLastError()
+            Dim errorCode As ApiError = code
 
             Select Case errorCode
                 Case ApiError.FileNotFound
@@ -50,7 +50,7 @@ Namespace WindowsMobile.InteropServices
                 Case CType(E_POINTER, ApiError)
                     Return New ExternalException("API function call failed: invalid pointer.")
                 Case ApiError.Success
-                    Return Nothing ' No error
+                    Return New ExternalException("API function call failed: no error code was set.")
                 Case Else
                     Return New ExternalException("Error calling API function. Error code: 0x" & CInt(errorCode).ToString("X"))
             End Select
