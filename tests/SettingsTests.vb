@@ -61,6 +61,15 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
+    Public Sub EmptyFieldsAreSavedAsZero()
+        Dim main = Ui.Start()
+        SaveSettings(main, New Dictionary(Of String, String) From {{"CallTxt", "ZL3TST"}, {"LatdegTxt", ""}, {"Latmintxt", ""}, {"HghtTxt", ""}, {"AOSel", ""}})
+        main.Dispose()
+        Assert.Equal({"Settings Saved"}, Ui.Messages)
+        Assert.Equal({"0", "0", "0"}, {Stored("Lat"), Stored("Hgt"), Stored("MinEl")})
+    End Sub
+
+    <Fact>
     Public Sub AfterTrialWrongCodeIsRefused()
         Store(Date.Now.AddDays(-10), "AO-07", "1234")
         Dim main = Ui.Start()

@@ -22,6 +22,17 @@ Public Class TrackingTests
         Assert.InRange(DEG(EL), 88.0F, 90.0F)
         Assert.InRange(RS, above - 25, above + 25)
         Assert.InRange(above, 1400.0F, 1500.0F)
+
+        ' A new local date on the same UTC date is taken up: here the zone moves a day back.
+        Try
+            Environment.SetEnvironmentVariable("TZ", "Pacific/Pago_Pago")
+            TimeZoneInfo.ClearCachedData()
+            ProcessTime()
+            Assert.Equal(FNday(Date.Now.Year, Date.Now.Month, Date.Now.Day), Dnl)
+        Finally
+            Environment.SetEnvironmentVariable("TZ", "Pacific/Auckland")
+            TimeZoneInfo.ClearCachedData()
+        End Try
     End Sub
 
     Private Shared Function Rows(ByVal list As ListView) As List(Of String())
@@ -77,6 +88,37 @@ Public Class TrackingTests
                 If k = 0 Then Assert.InRange(DEG(EL), -5.0F, 5.0F) Else Assert.Equal(Math.Sign(k), Math.Sign(DEG(EL)))
             Next
         Next
+    End Sub
+
+    ''' <summary>The passes of the given days from 21:36 UTC on 20 December, scanned on a thread of its own.</summary>
+    Private Shared Function Scan(ByVal sat As String, ByVal lat As Single, ByVal days As Integer) As List(Of String())
+        SatName = sat
+        ReadElements()
+        Dim lon As Single = 172.25F, height As Single = 0
+        PROCinit_obs(lat, lon, height)
+        Dn = FNday(2026, 12, 20)
+        TN = 0.9F
+        PROCsatvec(Dn, TN)
+        PROCrangevec(Dn, TN)
+        Using f As New Form3
+            Ui.Ctl(Of CheckBox)(f, "CheckBox1").Checked = True
+            Dim worker As New Threading.Thread(Sub() f.ProcAOS(days)) With {.IsBackground = True}
+            worker.Start()
+            Assert.True(worker.Join(TimeSpan.FromSeconds(60)), sat & ": the scan did not end")
+            Return Rows(Ui.Ctl(Of ListView)(f, "LView1"))
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub ScanEndsAfterTheLastDay()
+        Ui.Start().Dispose()
+        ' From 89 degrees north the ISS never rises.
+        Assert.Empty(Scan("ISS", 89, 1))
+        ' From Christchurch no AO-07 pass ends between 21:36 and midnight UTC for weeks.
+        Dim days = Enumerable.Range(CInt(FNday(2026, 12, 20)), 3).Select(Function(d) FNShtdate(d)).ToList()
+        Dim rows = Scan("AO-07", -43.5F, 1)
+        Assert.NotEmpty(rows)
+        Assert.All(rows, Sub(row) Assert.Contains(row(0), days))
     End Sub
 
     <Fact>

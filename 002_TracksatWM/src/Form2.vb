@@ -18,7 +18,7 @@ Public Class Form2
         ' Form2_Load relies on this to split on ".".
         Dim culture As New System.Globalization.CultureInfo("en-US", False)
         ' Only digits pass, so minus signs and points are rejected and the sign comes from the
-        ' hemisphere selectors. An empty field passes this check.
+        ' hemisphere selectors. An empty field passes this check and counts as 0.
         For Each ch As Char In Me.Latmintxt.Text
             If Char.IsDigit(ch) = False Then
                 MessageBox.Show("Invalid character in Lat Minutes entry.")
@@ -58,9 +58,9 @@ Public Class Form2
         ' The minutes field is joined as the digits after the point, so 51 and 5 give "51.5"
         ' and 51 and 30 give "51.30". Form2_Load splits on the same point, so the two texts
         ' survive a round trip.
-        latstring = LatdegTxt.Text & "." & Latmintxt.Text
+        latstring = "0" & LatdegTxt.Text & "." & Latmintxt.Text
 
-        lonstring = LondegTxt.Text & "." & lonmintxt.Text
+        lonstring = "0" & LondegTxt.Text & "." & lonmintxt.Text
         lathem = DomainUpDown1.Text
         lonhem = DomainUpDown2.Text
         If lathem = "S" Then latstring = "-" & latstring
@@ -69,8 +69,8 @@ Public Class Form2
         ObsvLoc = CallTxt.Text
         ObsvLat = Convert.ToSingle(latstring, culture.NumberFormat)
         ObsvLon = Convert.ToSingle(lonstring, culture.NumberFormat)
-        ObsvHt = Convert.ToSingle(HghtTxt.Text, culture.NumberFormat)
-        MinEl = CInt(AOSel.Text)
+        ObsvHt = Convert.ToSingle("0" & HghtTxt.Text, culture.NumberFormat)
+        MinEl = CInt("0" & AOSel.Text)
         RegNo = RegNoTxt.Text
 
         LA = ObsvLat

@@ -19,6 +19,9 @@ Public Class Form3
         ComboBox1.Enabled = False
     End Sub
 
+    ' Whether the list was made in UTC, whatever CheckBox1 shows now.
+    Private ListInUtc As Boolean
+
     Public Sub ProcAOS(ByVal NoDays As Integer)
         Dim minutes, seconds, minutes1, DurH As String
         Dim EL1, DNA1, DNAA As Single
@@ -52,6 +55,7 @@ Public Class Form3
         LView1.CheckBoxes = True
         LView1.FullRowSelect = True
 
+        ListInUtc = CheckBox1.Checked
         LView1.Columns.Add("Date [day]", 101, HorizontalAlignment.Left)
         LView1.Columns.Add("AOS", 44, HorizontalAlignment.Left)
         LView1.Columns.Add("Dur'n", 41, HorizontalAlignment.Left)
@@ -59,11 +63,12 @@ Public Class Form3
 
         DEn = NoDays
         ' After this loop DNA is at or past Dn + NoDays. The loop below adds the passes between
-        ' midnight and TN on that last day.
+        ' midnight and TN on that last day. A satellite that never rises, or never sets, ends
+        ' each search two days past the last day.
         While DNA < Dn + DEn
             SystemIdleTimerReset()      'keep window from dissapearing 
             ' on appt pocket prior to 2002
-            While DEG(EL) < 0
+            While DEG(EL) < 0 And DNA < Dn + DEn + 2
                 TNA = TNA + AOSInc
                 If TNA >= 1 Then
                     TNA = TNA - 1
@@ -104,7 +109,7 @@ Public Class Form3
             End If
             'get max el
             EL1 = DEG(EL)
-            While DEG(EL) > 0	 'got a pass!
+            While DEG(EL) > 0 And DNA < Dn + DEn + 2	 'got a pass!
                 TNA = TNA + AOSInc
                 If TNA >= 1 Then
                     DNA = DNA + 1
@@ -157,8 +162,8 @@ Public Class Form3
             End If
         End While
 
-        While TNA < TN 'display remaining times in last day
-            While DEG(EL) < 0
+        While TNA < TN And DNA = Dn + DEn 'display remaining times in last day
+            While DEG(EL) < 0 And DNA < Dn + DEn + 2
                 TNA = TNA + AOSInc
                 If TNA >= 1 Then
                     TNA = TNA - 1
@@ -196,7 +201,7 @@ Public Class Form3
 
             'get max el
             EL1 = DEG(EL)
-            While DEG(EL) > 0	 'got a pass!
+            While DEG(EL) > 0 And DNA < Dn + DEn + 2	 'got a pass!
                 TNA = TNA + AOSInc
                 If TNA >= 1 Then
                     DNA = DNA + 1
@@ -292,9 +297,9 @@ Public Class Form3
         OLdur = TimeSpan.Parse(ADur)
         Dim SpanTime As Double
         SpanTime = TimeOffset
-        ' Checked means the list shows UTC, so TimeOffset hours are added for the calendar.
-        ' Unchecked times are already local.
-        If Not CheckBox1.Checked Then
+        ' A list made in UTC gets TimeOffset hours added for the calendar. Local times are
+        ' already local.
+        If Not ListInUtc Then
             SpanTime = 0
         End If
         Dim StartDateTIme As Date

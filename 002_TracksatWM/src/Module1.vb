@@ -448,7 +448,8 @@ Module Module1
     Function FNAsn(ByRef x As Single) As Single
 
         If (x * x > 1) Then
-            MsgBox("FNAsn ERROR!")
+            ' Rounding past 1 is the end of the range.
+            Return PI / 2 * Sign(x)
         Else
             Return Atan(x / Sqrt(-x * x + 1))
         End If
@@ -558,7 +559,8 @@ Module Module1
         StrDateu = FormatDateTime(dteUtc, DateFormat.ShortDate)
         StrTimel = FormatDateTime(dteLocal, DateFormat.LongTime)
         StrTimeu = FormatDateTime(dteUtc, DateFormat.LongTime)
-        If OldDate <> StrDateu Then
+        ' Both dates are kept, so a new local date that is still the same UTC date counts too.
+        If OldDate <> StrDateu & StrDatel Then
             Yrl = DatePart(DateInterval.Year, dteLocal)
             Yr = DatePart(DateInterval.Year, dteUtc)
             Mtl = DatePart(DateInterval.Month, dteLocal)
@@ -567,7 +569,7 @@ Module Module1
             Dyu = DatePart(DateInterval.Day, dteUtc)
             Dnl = FNday(Yrl, Mtl, Dyl)
             Dn = FNday(Yr, Mt, Dyu)
-            OldDate = StrDateu
+            OldDate = StrDateu & StrDatel
         End If
         Hrl = Int(DatePart(DateInterval.Hour, dteLocal))
         Hru = Int(DatePart(DateInterval.Hour, dteUtc))
@@ -861,7 +863,7 @@ Module Module1
         Dim ANG As Single
 
         ANG = -FNdot(Sat, Sun)
-        If Math.Abs(ANG) > 1 Then ANG = 1
+        If Math.Abs(ANG) > 1 Then ANG = Math.Sign(ANG)
 
         UMD = RSat * Sqrt(1 - ANG * ANG) / RE 'upper moon distance
         If ANG >= 0 Then
