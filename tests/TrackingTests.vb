@@ -24,13 +24,14 @@ Public Class TrackingTests
         Assert.InRange(above, 1400.0F, 1500.0F)
 
         ' A new local date on the same UTC date is taken up: here the zone moves a day back.
+        Dim zone = Environment.GetEnvironmentVariable("TZ")
         Try
             Environment.SetEnvironmentVariable("TZ", "Pacific/Pago_Pago")
             TimeZoneInfo.ClearCachedData()
             ProcessTime()
             Assert.Equal(FNday(Date.Now.Year, Date.Now.Month, Date.Now.Day), Dnl)
         Finally
-            Environment.SetEnvironmentVariable("TZ", "Pacific/Auckland")
+            Environment.SetEnvironmentVariable("TZ", zone)
             TimeZoneInfo.ClearCachedData()
         End Try
     End Sub
