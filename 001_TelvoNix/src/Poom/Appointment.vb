@@ -153,7 +153,7 @@ Partial Public NotInheritable Class Appointment
 
   Private Declare Unicode Function IAppointment_put_Subject Lib "poomlib.dll" ( _
         ByVal self As IntPtr, _
-        ByRef zBody As String) As Integer
+        ByRef zSubject As String) As Integer
 
 
   Private Declare Function IAppointment_get_BodyInk Lib "poomlib.dll" ( _
@@ -397,9 +397,9 @@ Partial Public NotInheritable Class Appointment
 
     Get
       ' Native booleans are integers and are converted on both get and set.
-      Dim add As Integer = 0
-      CheckHResult(IAppointment_get_AllDayEvent(ComPointer, add))
-      Return VariantBoolToBoolean(add)
+      Dim result As Integer = 0
+      CheckHResult(IAppointment_get_AllDayEvent(ComPointer, result))
+      Return VariantBoolToBoolean(result)
     End Get
 
     Set(ByVal value As Boolean)
@@ -458,11 +458,11 @@ Partial Public NotInheritable Class Appointment
 
     Get
       Dim hr As Integer
-      Dim prxmbx As Integer = 0
-      hr = IAppointment_get_ReminderSet(ComPointer, prxmbx)
+      Dim result As Integer = 0
+      hr = IAppointment_get_ReminderSet(ComPointer, result)
 
       CheckHResult(hr)
-      Return VariantBoolToBoolean(prxmbx)
+      Return VariantBoolToBoolean(result)
 
     End Get
 

@@ -18,7 +18,7 @@ Namespace Poom
         End Function
 
         <DllImport("poomlib.dll", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _
-        Private Shared Function ICity_get_Latitude(ByVal self As IntPtr, ByRef pnLongitude As Int32) As Int32
+        Private Shared Function ICity_get_Latitude(ByVal self As IntPtr, ByRef pnLatitude As Int32) As Int32
         End Function
 
         <DllImport("poomlib.dll", ExactSpelling:=True, CharSet:=CharSet.Ansi, SetLastError:=True)> _
@@ -108,9 +108,9 @@ Namespace Poom
 
         Public Property Latitude() As Int32
             Get
-                Dim nLongitude As Int32 = 0
-                Core.CheckHResult(ICity_get_Latitude(ComPointer, nLongitude))
-                Return nLongitude
+                Dim nLatitude As Int32 = 0
+                Core.CheckHResult(ICity_get_Latitude(ComPointer, nLatitude))
+                Return nLatitude
             End Get
             Set(ByVal Value As Int32)
                 ' The allowed span is half that of Longitude; -9000 and 9000 are accepted and 9001

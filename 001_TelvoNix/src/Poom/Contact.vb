@@ -18,8 +18,8 @@ Namespace Poom
 		''' Dates cross as Double OLE automation dates, passed by reference in both directions. Core
 		''' converts them to and from DateTime.
 		''' </summary>
-		Private Declare Function IContact_get_Birthday Lib "poomlib.dll" (ByVal self As IntPtr, ByRef pdAnniversary As Double) As Integer
-		Private Declare Function IContact_put_Birthday Lib "poomlib.dll" (ByVal self As IntPtr, ByRef dAnniversary As Double) As Integer
+		Private Declare Function IContact_get_Birthday Lib "poomlib.dll" (ByVal self As IntPtr, ByRef pdBirthday As Double) As Integer
+		Private Declare Function IContact_put_Birthday Lib "poomlib.dll" (ByVal self As IntPtr, ByRef dBirthday As Double) As Integer
 		Private Declare Function IContact_get_Anniversary Lib "poomlib.dll" (ByVal self As IntPtr, ByRef pdAnniversary As Double) As Integer
 		Private Declare Function IContact_put_Anniversary Lib "poomlib.dll" (ByVal self As IntPtr, ByRef dAnniversary As Double) As Integer
 		''' <summary>

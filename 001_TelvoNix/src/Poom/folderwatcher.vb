@@ -117,7 +117,7 @@ Public Class FolderWatcher
     ''' Matches the reported name exactly against the watch names. Any other name returns the zero
     ''' value of ItemType.
     ''' </summary>
-    Private Function GetItemTypeOtheDB(ByVal dbName As String) As ItemType
+    Private Function GetItemTypeOfDB(ByVal dbName As String) As ItemType
         Select Case dbName
             Case AppointmentsDB
                 Return ItemType.Appointment
@@ -151,21 +151,21 @@ Public Class FolderWatcher
         ' Drops notifications that arrive after Stop.
         If Not Me.Enabled Then Return
 
-        Dim evt As New FolderEventArgs(FolderEventType.ItemChanged, GetItemTypeOtheDB(e.DBName), e.Oid)
+        Dim evt As New FolderEventArgs(FolderEventType.ItemChanged, GetItemTypeOfDB(e.DBName), e.Oid)
         Me.OnItemChanged(evt)
     End Sub
 
     Private Sub myNotificator_CreateNotify(ByVal sender As Object, ByVal e As TelvoNix.WindowsMobile.Data.DBNotifyEventArgs) Handles myNotificator.CreateNotify
         If Not Me.Enabled Then Return
 
-        Dim evt As New FolderEventArgs(FolderEventType.ItemCreated, GetItemTypeOtheDB(e.DBName), e.Oid)
+        Dim evt As New FolderEventArgs(FolderEventType.ItemCreated, GetItemTypeOfDB(e.DBName), e.Oid)
         Me.OnItemCreated(evt)
     End Sub
 
     Private Sub myNotificator_DeleteNotify(ByVal sender As Object, ByVal e As TelvoNix.WindowsMobile.Data.DBNotifyEventArgs) Handles myNotificator.DeleteNotify
         If Not Me.Enabled Then Return
 
-        Dim evt As New FolderEventArgs(FolderEventType.ItemDeleted, GetItemTypeOtheDB(e.DBName), e.Oid)
+        Dim evt As New FolderEventArgs(FolderEventType.ItemDeleted, GetItemTypeOfDB(e.DBName), e.Oid)
         Me.OnItemDeleted(evt)
     End Sub
 #End Region

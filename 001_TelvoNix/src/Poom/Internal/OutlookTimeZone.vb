@@ -162,25 +162,25 @@ Namespace Poom.Internal
         Private ReadOnly Property CoreSupportsDst() As Boolean
             Get
                 ' The native value is 0 for False and nonzero for True.
-                Dim nullableBool As Integer = 0
-                Core.CheckHResult(ITimeZone_get_SupportsDST(CType(Me, IComWrapper).ComPointer, nullableBool))
-                Return Core.VariantBoolToBoolean(nullableBool)
+                Dim value As Integer = 0
+                Core.CheckHResult(ITimeZone_get_SupportsDST(CType(Me, IComWrapper).ComPointer, value))
+                Return Core.VariantBoolToBoolean(value)
             End Get
         End Property
 
         Private ReadOnly Property CoreIsStandardAbsoluteDate() As Boolean
             Get
-                Dim nullableBool As Integer = 0
-                Core.CheckHResult(ITimeZone_get_IsStandardAbsoluteDate(CType(Me, IComWrapper).ComPointer, nullableBool))
-                Return Core.VariantBoolToBoolean(nullableBool)
+                Dim value As Integer = 0
+                Core.CheckHResult(ITimeZone_get_IsStandardAbsoluteDate(CType(Me, IComWrapper).ComPointer, value))
+                Return Core.VariantBoolToBoolean(value)
             End Get
         End Property
 
         Private ReadOnly Property CoreIsDaylightAbsoluteDate() As Boolean
             Get
-                Dim nullableBool As Integer = 0
-                Core.CheckHResult(ITimeZone_get_IsDaylightAbsoluteDate(CType(Me, IComWrapper).ComPointer, nullableBool))
-                Return Core.VariantBoolToBoolean(nullableBool)
+                Dim value As Integer = 0
+                Core.CheckHResult(ITimeZone_get_IsDaylightAbsoluteDate(CType(Me, IComWrapper).ComPointer, value))
+                Return Core.VariantBoolToBoolean(value)
             End Get
         End Property
 

@@ -211,21 +211,21 @@ Namespace WindowsMobile.Data
                 ' Freed before any event is raised, so handlers never see the native notification.
                 ApiHelper.CheckResult(CeFreeNotification(info.Request.BaseAddress, m.LParam))
 
-                Dim dApi As New DBNotifyEventArgs(notification.oid, notification.oidParent, _
+                Dim args As New DBNotifyEventArgs(notification.oid, notification.oidParent, _
                                                     notification.dwParam, info.DBName)
 
                 ' Other notification types are freed but raise no event.
                 Select Case notification.uType
                     Case DB_CEOID_CREATED   ' A new record or database was created
-                        RaiseEvent CreateNotify(Me, dApi)
+                        RaiseEvent CreateNotify(Me, args)
                     Case DB_CEOID_CHANGED   ' Property in a record changed or record was moved 
                                             ' between databases in store
-                        RaiseEvent ChangeNotify(Me, dApi)
+                        RaiseEvent ChangeNotify(Me, args)
                     Case DB_CEOID_RECORD_DELETED    ' A record was deleted from a database
                         ' This code will never be executed.
                         ' As described in MSDN, DB_CEOID_RECORD_DELETED is returned only
                         ' when the database opens by calling CeOpenDatabaseEx with Db_Blind
-                        RaiseEvent DeleteNotify(Me, dApi)
+                        RaiseEvent DeleteNotify(Me, args)
                 End Select
             End If
         End Sub
@@ -235,10 +235,10 @@ Namespace WindowsMobile.Data
         ''' </summary>
         Public Overloads Sub Dispose() Implements IDisposable.Dispose
             Dim de As DictionaryEntry
-            Dim de1 As IDictionaryEnumerator = Me.myNotifyInfos.GetEnumerator
+            Dim entries As IDictionaryEnumerator = Me.myNotifyInfos.GetEnumerator
 
-            While de1.MoveNext
-                de = CType(de1.Current, DictionaryEntry)
+            While entries.MoveNext
+                de = CType(entries.Current, DictionaryEntry)
                 ' Dispose runs on the stored copy, which closes its handle and frees its request
                 ' block.
                 CType(de.Value, IDisposable).Dispose()
@@ -253,10 +253,10 @@ Namespace WindowsMobile.Data
         ''' </summary>
         Protected Overloads Overrides Sub Finalize()
             Dim de As DictionaryEntry
-            Dim de1 As IDictionaryEnumerator = Me.myNotifyInfos.GetEnumerator
+            Dim entries As IDictionaryEnumerator = Me.myNotifyInfos.GetEnumerator
 
-            While de1.MoveNext
-                de = CType(de1.Current, DictionaryEntry)
+            While entries.MoveNext
+                de = CType(entries.Current, DictionaryEntry)
                 CType(de.Value, IDisposable).Dispose()
             End While
         End Sub

@@ -54,7 +54,7 @@ Namespace WindowsMobile.Data
                         Return BitConverter.ToInt16(BitConverter.GetBytes(Me.myValue1), 0)
                     Case DBPropertyType.Int32, DBPropertyType.UInt32
                         Return Me.myValue1
-                    Case DBPropertyType.Int64
+                    Case DBPropertyType.Double
                         ' Code 5 is an 8-byte double, its low half first.
                         Return BitConverter.Int64BitsToDouble((CType(Me.myValue2, Int64) << 32) Or (Me.myValue1 And &HFFFFFFFFL))
                     Case DBPropertyType.String

@@ -11,6 +11,6 @@ Namespace WindowsMobile.Data
         [String] = 31
         CeBlob = 65
         [Boolean] = 11
-        Int64 = 5
+        [Double] = 5
     End Enum
 End Namespace
