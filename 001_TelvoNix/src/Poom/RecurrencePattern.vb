@@ -395,7 +395,7 @@ Namespace Poom
                     Throw New ArgumentOutOfRangeException(Core.GetExceptionString( _
                         "Common_PropertyOutOfRange", "Instance", 1, 5))
                 End If
-                Core.CheckHResult(IRecurrencePattern_put_Instance(Me.ComPointer, CInt(Value)))
+                Core.CheckHResult(IRecurrencePattern_put_Instance(Me.ComPointer, Value))
             End Set
         End Property
 

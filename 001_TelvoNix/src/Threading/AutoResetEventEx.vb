@@ -54,9 +54,9 @@ Namespace Threading
             If Me.myDisposed Then
                 Throw New ObjectDisposedException(Me.GetType().Name)
             End If
-            ' 1 is EVENT_PULSE. On an auto-reset event it releases at most one waiter and leaves
-            ' the event nonsignaled.
-            ApiHelper.CheckResult(Native.EventModify(MyBase.Handle, 1))
+            ' On an auto-reset event a pulse releases at most one waiter and leaves the event
+            ' nonsignaled.
+            ApiHelper.CheckResult(Native.EventModify(MyBase.Handle, Native.EVENT_PULSE))
         End Sub
 
 
@@ -64,8 +64,8 @@ Namespace Threading
             If Me.myDisposed Then
                 Throw New ObjectDisposedException(Me.GetType().Name)
             End If
-            ' 3 is EVENT_SET. The event stays signaled until one waiter is released.
-            ApiHelper.CheckResult(Native.EventModify(MyBase.Handle, 3))
+            ' The event stays signaled until one waiter is released.
+            ApiHelper.CheckResult(Native.EventModify(MyBase.Handle, Native.EVENT_SET))
         End Sub
 
 
@@ -73,8 +73,7 @@ Namespace Threading
             If Me.myDisposed Then
                 Throw New ObjectDisposedException(Me.GetType().Name)
             End If
-            ' 2 is EVENT_RESET.
-            ApiHelper.CheckResult(Native.EventModify(MyBase.Handle, 2))
+            ApiHelper.CheckResult(Native.EventModify(MyBase.Handle, Native.EVENT_RESET))
         End Sub
 
 
@@ -106,12 +105,8 @@ Namespace Threading
             <DllImport("coredll", CharSet:=CharSet.Ansi, ExactSpelling:=True, SetLastError:=True)> _
             Public Shared Function EventModify(ByVal hEvent As IntPtr, ByVal func As Integer) As Integer
             End Function
-            ' Constants
+            ' Constants: the func values for EventModify.
             Public Const EVENT_PULSE As Integer = 1
-            ''' <summary>
-            ''' These are the func values for EventModify; the methods above pass the same numbers
-            ''' as literals.
-            ''' </summary>
             Public Const EVENT_RESET As Integer = 2
             Public Const EVENT_SET As Integer = 3
         End Class

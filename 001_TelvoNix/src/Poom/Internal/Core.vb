@@ -147,7 +147,7 @@ Namespace Poom.Internal
 
 #Region "Public methods"
 
-#Region "Initializiation"
+#Region "Initialization"
 
         Private Sub New()
         End Sub

@@ -153,7 +153,7 @@ Namespace Poom.Internal
         Private ReadOnly Property CoreBias() As TimeSpan
             Get
                 Dim lBias As Integer = 0
-                Core.CheckHResult(ITimeZone_get_Bias(CType(Me, IComWrapper).ComPointer, lBias))
+                Core.CheckHResult(ITimeZone_get_Bias(ComPointer, lBias))
                 Return TimeSpan.FromMinutes(lBias)
             End Get
         End Property
@@ -163,7 +163,7 @@ Namespace Poom.Internal
             Get
                 ' The native value is 0 for False and nonzero for True.
                 Dim value As Integer = 0
-                Core.CheckHResult(ITimeZone_get_SupportsDST(CType(Me, IComWrapper).ComPointer, value))
+                Core.CheckHResult(ITimeZone_get_SupportsDST(ComPointer, value))
                 Return Core.VariantBoolToBoolean(value)
             End Get
         End Property
@@ -171,7 +171,7 @@ Namespace Poom.Internal
         Private ReadOnly Property CoreIsStandardAbsoluteDate() As Boolean
             Get
                 Dim value As Integer = 0
-                Core.CheckHResult(ITimeZone_get_IsStandardAbsoluteDate(CType(Me, IComWrapper).ComPointer, value))
+                Core.CheckHResult(ITimeZone_get_IsStandardAbsoluteDate(ComPointer, value))
                 Return Core.VariantBoolToBoolean(value)
             End Get
         End Property
@@ -179,7 +179,7 @@ Namespace Poom.Internal
         Private ReadOnly Property CoreIsDaylightAbsoluteDate() As Boolean
             Get
                 Dim value As Integer = 0
-                Core.CheckHResult(ITimeZone_get_IsDaylightAbsoluteDate(CType(Me, IComWrapper).ComPointer, value))
+                Core.CheckHResult(ITimeZone_get_IsDaylightAbsoluteDate(ComPointer, value))
                 Return Core.VariantBoolToBoolean(value)
             End Get
         End Property
@@ -187,7 +187,7 @@ Namespace Poom.Internal
         Private ReadOnly Property CoreStandardDate() As DateTime
             Get
                 Dim oleDate As Double = 0.0#
-                Core.CheckHResult(ITimeZone_get_StandardDate(CType(Me, IComWrapper).ComPointer, oleDate))
+                Core.CheckHResult(ITimeZone_get_StandardDate(ComPointer, oleDate))
                 Return Core.OleDateToDateTime(oleDate)
             End Get
         End Property
@@ -195,7 +195,7 @@ Namespace Poom.Internal
         Private ReadOnly Property CoreStandardBias() As TimeSpan
             Get
                 Dim lBias As Integer = 0
-                Core.CheckHResult(ITimeZone_get_StandardBias(CType(Me, IComWrapper).ComPointer, lBias))
+                Core.CheckHResult(ITimeZone_get_StandardBias(ComPointer, lBias))
                 Return TimeSpan.FromMinutes(lBias)
             End Get
         End Property
@@ -209,7 +209,7 @@ Namespace Poom.Internal
                 Dim result As String = String.Empty
                 Dim ptr As IntPtr = IntPtr.Zero
                 Try
-                    Core.CheckHResult(ITimeZone_get_StandardName(CType(Me, IComWrapper).ComPointer, ptr))
+                    Core.CheckHResult(ITimeZone_get_StandardName(ComPointer, ptr))
                     result = Marshal.PtrToStringUni(ptr)
                 Finally
                     Core.SysFreeString(ptr)
@@ -222,7 +222,7 @@ Namespace Poom.Internal
         Private ReadOnly Property CoreStandardDayOfWeekMask() As DaysOfWeek
             Get
                 Dim value As Integer = 0
-                Core.CheckHResult(ITimeZone_get_StandardDayOfWeekMask(CType(Me, IComWrapper).ComPointer, value))
+                Core.CheckHResult(ITimeZone_get_StandardDayOfWeekMask(ComPointer, value))
                 Return CType(value, DaysOfWeek)
             End Get
         End Property
@@ -230,7 +230,7 @@ Namespace Poom.Internal
         Private ReadOnly Property CoreStandardInstance() As Integer
             Get
                 Dim value As Integer = 0
-                Core.CheckHResult(ITimeZone_get_StandardInstance(CType(Me, IComWrapper).ComPointer, value))
+                Core.CheckHResult(ITimeZone_get_StandardInstance(ComPointer, value))
                 Return value
             End Get
         End Property
@@ -238,7 +238,7 @@ Namespace Poom.Internal
         Private ReadOnly Property CoreStandardMonthOfYear() As Integer
             Get
                 Dim value As Integer = 0
-                Core.CheckHResult(ITimeZone_get_StandardMonthOfYear(CType(Me, IComWrapper).ComPointer, value))
+                Core.CheckHResult(ITimeZone_get_StandardMonthOfYear(ComPointer, value))
                 Return value
             End Get
         End Property
@@ -246,7 +246,7 @@ Namespace Poom.Internal
         Private ReadOnly Property CoreDaylightDate() As DateTime
             Get
                 Dim oleDate As Double = 0.0#
-                Core.CheckHResult(ITimeZone_get_DaylightDate(CType(Me, IComWrapper).ComPointer, oleDate))
+                Core.CheckHResult(ITimeZone_get_DaylightDate(ComPointer, oleDate))
                 Return Core.OleDateToDateTime(oleDate)
             End Get
         End Property
@@ -254,7 +254,7 @@ Namespace Poom.Internal
         Public ReadOnly Property CoreDaylightBias() As TimeSpan
             Get
                 Dim lBias As Integer = 0
-                Core.CheckHResult(ITimeZone_get_DaylightBias(CType(Me, IComWrapper).ComPointer, lBias))
+                Core.CheckHResult(ITimeZone_get_DaylightBias(ComPointer, lBias))
                 Return TimeSpan.FromMinutes(lBias)
             End Get
         End Property
@@ -264,7 +264,7 @@ Namespace Poom.Internal
                 Dim result As String = String.Empty
                 Dim ptr As IntPtr = IntPtr.Zero
                 Try
-                    Core.CheckHResult(ITimeZone_get_DaylightName(CType(Me, IComWrapper).ComPointer, ptr))
+                    Core.CheckHResult(ITimeZone_get_DaylightName(ComPointer, ptr))
                     result = Marshal.PtrToStringUni(ptr)
                 Finally
                     Core.SysFreeString(ptr)
@@ -277,7 +277,7 @@ Namespace Poom.Internal
         Private ReadOnly Property CoreDaylightDayOfWeekMask() As DaysOfWeek
             Get
                 Dim value As Integer = 0
-                Core.CheckHResult(ITimeZone_get_DaylightDayOfWeekMask(CType(Me, IComWrapper).ComPointer, value))
+                Core.CheckHResult(ITimeZone_get_DaylightDayOfWeekMask(ComPointer, value))
                 Return CType(value, DaysOfWeek)
             End Get
         End Property
@@ -285,7 +285,7 @@ Namespace Poom.Internal
         Private ReadOnly Property CoreDaylightInstance() As Integer
             Get
                 Dim value As Integer = 0
-                Core.CheckHResult(ITimeZone_get_DaylightInstance(CType(Me, IComWrapper).ComPointer, value))
+                Core.CheckHResult(ITimeZone_get_DaylightInstance(ComPointer, value))
                 Return value
             End Get
         End Property
@@ -293,7 +293,7 @@ Namespace Poom.Internal
         Private ReadOnly Property CoreDaylightMonthOfYear() As Integer
             Get
                 Dim value As Integer = 0
-                Core.CheckHResult(ITimeZone_get_DaylightMonthOfYear(CType(Me, IComWrapper).ComPointer, value))
+                Core.CheckHResult(ITimeZone_get_DaylightMonthOfYear(ComPointer, value))
                 Return value
             End Get
         End Property
@@ -319,7 +319,7 @@ Namespace Poom.Internal
         ''' The native object is released only when the garbage collector finalizes this wrapper.
         ''' </summary>
         Protected Overrides Sub Finalize()
-            Core.ReleaseComPtr(CType(Me, IComWrapper).ComPointer)
+            Core.ReleaseComPtr(ComPointer)
             MyBase.Finalize()
         End Sub
 

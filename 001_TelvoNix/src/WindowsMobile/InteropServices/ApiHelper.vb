@@ -34,9 +34,7 @@ Namespace WindowsMobile.InteropServices
         ''' ExternalException with the code in hex, e.g. 1234 reads "Error code: 0x4D2".
         ''' </summary>
         Private Shared Function GetExceptionForError(ByVal code As ApiError) As Exception
-            Dim errorCode As ApiError = code
-
-            Select Case errorCode
+            Select Case code
                 Case ApiError.FileNotFound
                     Return New FileNotFoundException("API function call failed: file not found.")
                 Case ApiError.InvalidParameter
@@ -52,7 +50,7 @@ Namespace WindowsMobile.InteropServices
                 Case ApiError.Success
                     Return New ExternalException("API function call failed: no error code was set.")
                 Case Else
-                    Return New ExternalException("Error calling API function. Error code: 0x" & CInt(errorCode).ToString("X"))
+                    Return New ExternalException("Error calling API function. Error code: 0x" & CInt(code).ToString("X"))
             End Select
         End Function
 
