@@ -106,7 +106,7 @@ Public Class Form2
 
     Private Sub Form2_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim i As Integer
-        Dim Latdegs, LatMins, LATstring, LatHem, LonHem, LondegS, LonMinS, LONstring, CONvAlt As String
+        Dim Latdegs, LatMins, LATstring, LatHem, LonHem, LondegS, LonMinS, LONstring As String
         Dim culture As New System.Globalization.CultureInfo("en-US", False)
 
         CallTxt.Text = ObsvLoc
@@ -154,8 +154,7 @@ Public Class Form2
 
         DomainUpDown1.Text = LatHem
         DomainUpDown2.Text = LonHem
-        CONvAlt = System.Convert.ToString(ObsvHt, culture.NumberFormat)
-        HghtTxt.Text = CONvAlt
+        HghtTxt.Text = System.Convert.ToString(ObsvHt, culture.NumberFormat)
         If RegVer Then
             RegNoTxt.Text = RegNo
         Else

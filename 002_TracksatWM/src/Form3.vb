@@ -11,9 +11,7 @@ Public Class Form3
     End Sub
 
     Private Sub ComboBox1_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ComboBox1.SelectedIndexChanged
-        Dim n As Single
-        n = ComboBox1.SelectedItem
-        ProcAOS(n)
+        ProcAOS(ComboBox1.SelectedItem)
         ' Columns are added on every ProcAOS call. Disabling the combo stops a second selection
         ' from adding them again until Reset clears the view.
         ComboBox1.Enabled = False
@@ -23,11 +21,11 @@ Public Class Form3
     Private ListInUtc As Boolean
 
     Public Sub ProcAOS(ByVal NoDays As Integer)
-        Dim minutes, seconds, minutes1, DurH As String
+        Dim AosH, AosM, DurM, DurH As String
         Dim EL1, DNA1, DNAA As Single
-        Dim DEn, TNAn As Single
-        Dim X, Y, Z As Single
-        Dim DurM As Single
+        Dim TNAn As Single
+        Dim X, Y As Single
+        Dim DurDays As Single
         Dim MaxElsS As String
 
         'work out time offset to anouncedue Hrs-+ valid for
@@ -48,7 +46,7 @@ Public Class Form3
         Dim AOSInc As Single
         ' One orbit spans 2π/MMS in the same day-fraction units as TNA, so each step is 1/NoPts of
         ' an orbit. For example, a 0.07-day orbit gives steps of 0.0007 day, about one minute.
-        AOSInc = (1 / (MMS / (2 * CSng(System.Math.PI)))) / NoPts
+        AOSInc = (1 / (MMS / (2 * PI))) / NoPts
 
         'show times/date first
         LView1.View = System.Windows.Forms.View.Details
@@ -61,14 +59,13 @@ Public Class Form3
         LView1.Columns.Add("Dur'n", 41, HorizontalAlignment.Left)
         LView1.Columns.Add("Elv'n", 38, HorizontalAlignment.Left)
 
-        DEn = NoDays
         ' After this loop DNA is at or past Dn + NoDays. The loop below adds the passes between
         ' midnight and TN on that last day. A satellite that never rises, or never sets, ends
         ' each search two days past the last day.
-        While DNA < Dn + DEn
+        While DNA < Dn + NoDays
             SystemIdleTimerReset()      'keep window from dissapearing 
             ' on appt pocket prior to 2002
-            While DEG(EL) < 0 And DNA < Dn + DEn + 2
+            While DEG(EL) < 0 And DNA < Dn + NoDays + 2
                 TNA = TNA + AOSInc
                 If TNA >= 1 Then
                     TNA = TNA - 1
@@ -95,21 +92,19 @@ Public Class Form3
                     X = X + 1
                 End If
             End If
-            ' Despite the names, minutes holds the hour and seconds the minute. For example, X =
-            ' 0.5625 gives 13.5, which shows as "13:30".
-            minutes = Int(1440 * X / 60)
-            seconds = Int((1440 * X / 60 - minutes) * 60)
-            minutes = minutes
-            If Len(minutes) < 2 Then
-                minutes = "0" & minutes
+            ' AosH holds the hour and AosM the minute. For example, X = 0.5625 gives 13.5, which
+            ' shows as "13:30".
+            AosH = Int(1440 * X / 60)
+            AosM = Int((1440 * X / 60 - AosH) * 60)
+            If Len(AosH) < 2 Then
+                AosH = "0" & AosH
             End If
-            seconds = seconds
-            If Len(seconds) < 2 Then
-                seconds = "0" & seconds
+            If Len(AosM) < 2 Then
+                AosM = "0" & AosM
             End If
             'get max el
             EL1 = DEG(EL)
-            While DEG(EL) > 0 And DNA < Dn + DEn + 2	 'got a pass!
+            While DEG(EL) > 0 And DNA < Dn + NoDays + 2	 'got a pass!
                 TNA = TNA + AOSInc
                 If TNA >= 1 Then
                     DNA = DNA + 1
@@ -124,24 +119,21 @@ Public Class Form3
             ' are not listed.
             If EL1 > MinEl Then
                 Y = TNA
-                Z = DNA
                 ' A pass that crosses midnight wrapped TNA back below 1, so add a day before
                 ' subtracting. For example, AOS at 0.99 and LOS at 0.01 gives 1.01 - 0.99 = 0.02
                 ' day.
                 If DNA = DNA1 Then
-                    DurM = Y - TNAn
+                    DurDays = Y - TNAn
                 Else
                     Y = Y + 1
-                    DurM = Y - TNAn
+                    DurDays = Y - TNAn
                 End If
-                ' DurH is whole hours and minutes1 the remaining minutes. For example, 0.02 day is
+                ' DurH is whole hours and DurM the remaining minutes. For example, 0.02 day is
                 ' 0.48 h, which shows as "0:28".
-                DurH = Int(1440 * DurM / 60)
-                minutes1 = Int((1440 * DurM / 60 - DurH) * 60)
-                DurH = DurH
-                minutes1 = minutes1
-                If Len(minutes1) < 2 Then
-                    minutes1 = "0" & minutes1
+                DurH = Int(1440 * DurDays / 60)
+                DurM = Int((1440 * DurDays / 60 - DurH) * 60)
+                If Len(DurM) < 2 Then
+                    DurM = "0" & DurM
                 End If
                 'check for out of sight
                 EL1 = FormatNumber(EL1, 0)
@@ -152,18 +144,16 @@ Public Class Form3
                 End If
                 'record date, time, duration and max-el
                 Dim LI As New ListViewItem()
-                Dim DateM As String
-                DateM = FNShtdate(DNAA)
-                LI.Text = DateM
-                LI.SubItems.Add(minutes + ":" + seconds)
-                LI.SubItems.Add(DurH + ":" + minutes1)
+                LI.Text = FNShtdate(DNAA)
+                LI.SubItems.Add(AosH + ":" + AosM)
+                LI.SubItems.Add(DurH + ":" + DurM)
                 LI.SubItems.Add(MaxElsS)
                 LView1.Items.Add(LI)
             End If
         End While
 
-        While TNA < TN And DNA = Dn + DEn 'display remaining times in last day
-            While DEG(EL) < 0 And DNA < Dn + DEn + 2
+        While TNA < TN And DNA = Dn + NoDays 'display remaining times in last day
+            While DEG(EL) < 0 And DNA < Dn + NoDays + 2
                 TNA = TNA + AOSInc
                 If TNA >= 1 Then
                     TNA = TNA - 1
@@ -188,20 +178,18 @@ Public Class Form3
                     X = X + 1
                 End If
             End If
-            minutes = Int(1440 * X / 60)
-            seconds = Int((1440 * X / 60 - minutes) * 60)
-            minutes = minutes
-            If Len(minutes) < 2 Then
-                minutes = "0" & minutes
+            AosH = Int(1440 * X / 60)
+            AosM = Int((1440 * X / 60 - AosH) * 60)
+            If Len(AosH) < 2 Then
+                AosH = "0" & AosH
             End If
-            seconds = seconds
-            If Len(seconds) < 2 Then
-                seconds = "0" & seconds
+            If Len(AosM) < 2 Then
+                AosM = "0" & AosM
             End If
 
             'get max el
             EL1 = DEG(EL)
-            While DEG(EL) > 0 And DNA < Dn + DEn + 2	 'got a pass!
+            While DEG(EL) > 0 And DNA < Dn + NoDays + 2	 'got a pass!
                 TNA = TNA + AOSInc
                 If TNA >= 1 Then
                     DNA = DNA + 1
@@ -214,19 +202,16 @@ Public Class Form3
             End While
             If EL1 > MinEl Then
                 Y = TNA
-                Z = DNA
                 If DNA = DNA1 Then
-                    DurM = Y - TNAn
+                    DurDays = Y - TNAn
                 Else
                     Y = Y + 1
-                    DurM = Y - TNAn
+                    DurDays = Y - TNAn
                 End If
-                DurH = Int(1440 * DurM / 60)
-                minutes1 = Int((1440 * DurM / 60 - DurH) * 60)
-                DurH = DurH
-                minutes1 = minutes1
-                If Len(minutes1) < 2 Then
-                    minutes1 = "0" & minutes1
+                DurH = Int(1440 * DurDays / 60)
+                DurM = Int((1440 * DurDays / 60 - DurH) * 60)
+                If Len(DurM) < 2 Then
+                    DurM = "0" & DurM
                 End If
                 'check for out of sight
                 EL1 = FormatNumber(EL1, 0)
@@ -237,11 +222,9 @@ Public Class Form3
                 End If
                 'record date, time, duration and max-el
                 Dim LI As New ListViewItem()
-                Dim DateM As String
-                DateM = FNShtdate(DNAA)
-                LI.Text = DateM
-                LI.SubItems.Add(minutes + ":" + seconds)
-                LI.SubItems.Add(DurH + ":" + minutes1)
+                LI.Text = FNShtdate(DNAA)
+                LI.SubItems.Add(AosH + ":" + AosM)
+                LI.SubItems.Add(DurH + ":" + DurM)
                 LI.SubItems.Add(MaxElsS)
                 LView1.Items.Add(LI)
             End If
@@ -302,10 +285,10 @@ Public Class Form3
         If Not ListInUtc Then
             SpanTime = 0
         End If
-        Dim StartDateTIme As Date
-        StartDateTIme = FormatDateTime(CStr(OLdate) & " " & CStr(OLtime))
+        Dim StartDateTime As Date
+        StartDateTime = FormatDateTime(CStr(OLdate) & " " & CStr(OLtime))
         Dim StartDateTime2 As Date
-        StartDateTime2 = DateAdd(DateInterval.Hour, SpanTime, StartDateTIme)
+        StartDateTime2 = DateAdd(DateInterval.Hour, SpanTime, StartDateTime)
         ' A new OutlookApplication is opened and disposed for each checked pass.
         Using poomApp As New OutlookApplication()
             Dim newAppt As Appointment =

@@ -56,7 +56,7 @@ Module Module1
     Public Vobs(2) As Single 'observer velocity
     Public MP(2) As Single 'area centre position
     Public Obs(2) As Single 'observer vector
-    Public Rl(2) As Single 'toadetic range
+    Public Rl(2) As Single 'topocentric range
     Public S(2) As Single 'sun-sat vector
     Public R(2) As Single 'sat-obs vector
     Public LatGrid(256) As Single
@@ -571,11 +571,11 @@ Module Module1
             Dn = FNday(Yr, Mt, Dyu)
             OldDate = StrDateu & StrDatel
         End If
-        Hrl = Int(DatePart(DateInterval.Hour, dteLocal))
-        Hru = Int(DatePart(DateInterval.Hour, dteUtc))
-        MinL = Int(DatePart(DateInterval.Minute, dteLocal))
-        MinU = Int(DatePart(DateInterval.Minute, dteUtc))
-        Sec = Int(DatePart(DateInterval.Second, dteLocal))
+        Hrl = DatePart(DateInterval.Hour, dteLocal)
+        Hru = DatePart(DateInterval.Hour, dteUtc)
+        MinL = DatePart(DateInterval.Minute, dteLocal)
+        MinU = DatePart(DateInterval.Minute, dteUtc)
+        Sec = DatePart(DateInterval.Second, dteLocal)
         MNL = MinL + Sec / 60
         MNU = MinU + Sec / 60
         TNL = (Hrl + MNL / 60) / 24 'time now in decimal days since midnight now
@@ -763,12 +763,7 @@ Module Module1
         ' Ant = Vector from Satellite along Antenna axis
         ' R = Vector from Observer to Satellite
         ' ObsU = Matrix to transform to the Obs local coordinate systems
-        Dim TSS As Single
-        Dim TGG As Single
-        Dim RRI As Single
-        Dim SQN As Single
-
-        TSS = FNghaa(DN, TN) 'GHA at time DN,TN
+        Call FNghaa(DN, TN) 'GHA at time DN,TN, into G
         Call PROCctog(Sat, Satg) 'sat vector (inertial to greenwich)
         Call PROCctog(Ant, Antg) 'antenna vector(inertial to greenwich)
         Dim I As Integer
@@ -784,10 +779,7 @@ Module Module1
         Rl(1) = ObsU(1, 0) * R(0) + ObsU(1, 1) * R(1) + ObsU(1, 2) * R(2)
         Rl(2) = ObsU(2, 0) * R(0) + ObsU(2, 1) * R(1) + ObsU(2, 2) * R(2)
         Call PROCrtop(Rl, EL, AZ)
-        TGG = FNdot(R, Antg)
-        RRI = -TGG
-        SQN = FNACS(RRI)
-        SQ = SQN
+        SQ = FNACS(-FNdot(R, Antg))
 
     End Sub
 
@@ -865,7 +857,7 @@ Module Module1
         ANG = -FNdot(Sat, Sun)
         If Math.Abs(ANG) > 1 Then ANG = Math.Sign(ANG)
 
-        UMD = RSat * Sqrt(1 - ANG * ANG) / RE 'upper moon distance
+        UMD = RSat * Sqrt(1 - ANG * ANG) / RE 'distance from the earth-sun line in earth radii
         If ANG >= 0 Then
             ECLS = " + "
         Else
